@@ -32,7 +32,7 @@ Public Class Plugin
     ''' Blocks on the modal form and returns the code it leaves in retCode.
     ''' </summary>
     Public Function Aggiorna() As Integer Implements PluginAPI.IPlugin.Aggiorna
-        Dim f As New frmStartTorterio
+        Dim f As New VellaTia.ApplicaAggMgx
         f.ShowDialog()
         Return f.retCode
     End Function

@@ -4,7 +4,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 
-Module SetupHelpers
+Public Module SetupHelpers
 
     Public Const Firma As Integer = 100
     Public Const SezPlugin As String = "plug100"

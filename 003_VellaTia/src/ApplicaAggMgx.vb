@@ -4,6 +4,7 @@ Public NotInheritable Class ApplicaAggMgx
     ''' started.
     ''' </summary>
     Public Firma As Integer
+    Public retCode As Integer = 1
 
     Private BelrinorPath As String
     Private WithEvents Agg As AggiornaMgx

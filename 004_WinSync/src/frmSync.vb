@@ -75,7 +75,7 @@ Public Class frmSync
             System.IO.File.Exists(IO.Path.Combine(LocalRsyncPath, "rsync.exe")) = False Or
             System.IO.File.Exists(IO.Path.Combine(LocalRsyncPath, "7za.exe")) = False Or
             System.IO.File.Exists(IO.Path.Combine(LocalRsyncPath, "openssl.exe")) = False Then
-                Saggio.WriteSTS(clsSaggio.sts.erroreWH1)
+                Saggio.WriteSTS(clsSaggio.sts.ErrRsyncNotFound)
                 Me.Close()
             End If
         End If
@@ -169,7 +169,7 @@ Public Class frmSync
                     Me.TimerCore.Interval = 1000
                     Me.TimerCore.Tag = 2
                     NotifyIcon1.ShowBalloonTip(5, "winsync avviato", "WinSync è avviato regolarmente", ToolTipIcon.Info)
-                    Saggio.WriteSTS(clsSaggio.sts.connected)
+                    Saggio.WriteSTS(clsSaggio.sts.online)
                 Else
                     Log.Write("Off line:" & idcontratto(), "", Log.TipoErrore.Info)
                     Me.lblMsgs.Text = "Off-line: token(void):" & idcontratto()
@@ -189,10 +189,10 @@ Public Class frmSync
                         If HttpCmd.NeedUpdate Then
                             TimerCore.Enabled = False
 
-                            Saggio.WriteSTS(clsSaggio.sts.updating)
+                            Saggio.WriteSTS(clsSaggio.sts.updateWinSync)
                             If DownloadAndInstallNewVersion() = False Then
                                 ErrDisplay.SetError(lblProcess, "Non riesco ad eseguire l'aggiornamento automatico, verificare il file di log.")
-                                Saggio.WriteSTS(clsSaggio.sts.erroreUPD)
+                                Saggio.WriteSTS(clsSaggio.sts.ErrUpdWinsync)
                             Else
                                 Me.TimerCore.Interval = 5000
                             End If
@@ -213,7 +213,7 @@ Public Class frmSync
                     lblRsync.Text = HttpCmd.UrlRsync
                     lblID.Text = HttpCmd.IDpc
                     Me.TimerCore.Tag = 3
-                    Saggio.WriteSTS(clsSaggio.sts.readytogo)
+                    Saggio.WriteSTS(clsSaggio.sts.cycleON)
                 End If
 
             Case 3
@@ -228,24 +228,24 @@ Public Class frmSync
                             'il saggio non ha niente a che vedere col contenuto di questa directory perche' tale cartella è 
                             'normalmente parte del programma. Il saggio, esplicitando la versione portable, pretende nel suo pacchetto rsync.exe ed ssh.exe
                             'necessariamente.
-                            Saggio.WriteSTS(clsSaggio.sts.erroreWH1)
+                            Saggio.WriteSTS(clsSaggio.sts.ErrRsyncNotFound)
                             Me.Close()
                         End If
                     End If
-                    Saggio.WriteSTS(clsSaggio.sts.ready)
+                    Saggio.WriteSTS(clsSaggio.sts.cycleFREE)
                     If HttpCmd.ConfigurazioneScaduta Then
                         reloadConfig()
                         HttpCmd.Restart()
                     End If
                 Else
-                    Saggio.WriteSTS(clsSaggio.sts.processing)
+                    Saggio.WriteSTS(clsSaggio.sts.cycleBUSY)
                 End If
 
                 If HttpCmd.Test4Stop Then
                     HttpCmd.SendCliInfo()
                 End If
                 If HttpCmd.ClientStopped <> 0 Then
-                    Saggio.WriteSTS(clsSaggio.sts.stopping)
+                    Saggio.WriteSTS(clsSaggio.sts.stopped)
                     If HttpCmd.ProcessCount > 0 Then KillThreads(False)
                 Else
                     JobsHandler()
@@ -299,7 +299,7 @@ Public Class frmSync
                 If hj.IsNewReadme And hj.FlagPopupEmesso = 0 Then
                     hj.FlagPopupEmesso = 1
                     resetMenuDoc()
-                    Saggio.WriteSTS(clsSaggio.sts.doc)
+                    Saggio.WriteSTS(clsSaggio.sts.popDoc)
                     NotifyIcon1.ShowBalloonTip(5, "AVVISO", "Sono disponibili per la lettura alcuni documenti", ToolTipIcon.Info)
                 End If
             End If
@@ -517,7 +517,7 @@ Public Class frmSync
         mnuEleAgg.Hide()
         Select Case esito
             Case Is < 0
-                Saggio.WriteSTS(clsSaggio.sts.erroreWH4)
+                Saggio.WriteSTS(clsSaggio.sts.ErrPluginMancante)
             Case 0
                 Saggio.WriteSTS(IIf(idFirma = 100, clsSaggio.sts.applicaAggEnd, clsSaggio.sts.setpBkpEnd))
             Case Is > 0
@@ -667,7 +667,7 @@ Public Class frmSync
         If strId.Length = 0 And strMsg.Length = 0 Then Exit Sub
         Try
             Select Case strId
-                Case clsSaggio.comandi.GetCfg
+                Case clsSaggio.cmd.getConfig
                     Dim lstConfg As New List(Of String)
                     lstConfg.Add(AppTempPath())
                     lstConfg.Add(client())
@@ -681,7 +681,7 @@ Public Class frmSync
                     lstConfg.Add(HttpCmd.LocalBackupPathRoot)
                     ComandoSaggio.Add(strMsg)
                     ComandoSaggio.Add(String.Join("$", lstConfg.ToArray))
-                Case clsSaggio.comandi.GetJobs
+                Case clsSaggio.cmd.getJobs
                     ComandoSaggio.Add(strMsg & "$" & HttpCmd.Jobs.Count)
                     For Each hj As JobSync In HttpCmd.Jobs
                         Dim xrow As New List(Of String)
@@ -702,19 +702,19 @@ Public Class frmSync
                         xrow.Add(hj.MetaLicense)
                         ComandoSaggio.Add(String.Join("$", xrow.ToArray))
                     Next
-                Case clsSaggio.comandi.GetToken
+                Case clsSaggio.cmd.getToken
                     ComandoSaggio.Add(strMsg)
                     ComandoSaggio.Add(HttpCmd.IDtoken)
-                Case clsSaggio.comandi.DoChangeCfg
+                Case clsSaggio.cmd.doSetup
                     SilentCFG()
                     ComandoSaggio.Add(strMsg)
-                Case clsSaggio.comandi.RetokenAndStart
+                Case clsSaggio.cmd.doRestart
                     If HttpCmd.ProcessCount = 0 Then
                         HttpCmd.Restart()
                     Else
                         ComandoSaggio.Add("0")
                     End If
-                Case clsSaggio.comandi.startJobBk
+                Case clsSaggio.cmd.doBackup
                     Dim FlgEsiste As Boolean = False
                     For Each hJ As JobSync In HttpCmd.Jobs
                         If hJ.IDaggio = Vars(0) And hJ.TipoJob < 200 Then
@@ -729,7 +729,7 @@ Public Class frmSync
                         ComandoSaggio.Add(strMsg)
                         ComandoSaggio.Add("0")
                     End If
-                Case clsSaggio.comandi.reloadBkconfig
+                Case clsSaggio.cmd.doUpload
                     Dim FlgEsiste As Boolean = False
                     For Each hJ As JobSync In HttpCmd.Jobs
                         If hJ.IDaggio = Vars(0) And hJ.TipoJob = 300 Then
@@ -744,7 +744,7 @@ Public Class frmSync
                         ComandoSaggio.Add(strMsg)
                         ComandoSaggio.Add("0")
                     End If
-                Case clsSaggio.comandi.startJoboa
+                Case clsSaggio.cmd.doRestore
                     For Each hJ As JobSync In HttpCmd.Jobs
                         If hJ.IDaggio = Vars(0) Then
                             Dim nFrm As New frmRestore
@@ -752,23 +752,23 @@ Public Class frmSync
                             nFrm.JobUsed = hJ
                             nFrm.StartBackup()
                             If nFrm.LastMsg.Length > 0 Then
-                                Saggio.WriteSTS(clsSaggio.sts.bkpError & "$" & hJ.IDaggio)
+                                Saggio.WriteSTS(clsSaggio.sts.ErrRipristino & "$" & hJ.IDaggio)
                             Else
                                 Saggio.WriteSTS("130" & "$" & hJ.IDaggio)
                             End If
                             Exit For
                         End If
                     Next
-                Case clsSaggio.comandi.DoFullRestart
+                Case clsSaggio.cmd.doEnd
                     If HttpCmd.ProcessCount > 0 Then
                         ComandoSaggio.Add("0")
                     Else
                         Me.Close()
                     End If
-                Case clsSaggio.comandi.startAggJob
+                Case clsSaggio.cmd.startAppAgg
                     EseguiAggiornamentoByFirma(100)
                     ComandoSaggio.Add(strMsg)
-                Case clsSaggio.comandi.getBackupConfig
+                Case clsSaggio.cmd.setpBkpLoad
                     Dim wBkCfg As New clsSetupBackup
                     wBkCfg.IsItOnline()
 
@@ -798,7 +798,7 @@ Public Class frmSync
                         xlistSub.Clear()
                         ComandoSaggio.Add(String.Join("$", xListRow.ToArray))
                     Next
-                Case clsSaggio.comandi.putBackupConfig
+                Case clsSaggio.cmd.setpBkpSave
                     Dim wBkCfg As New clsSetupBackup
                     For Each xbkRow As String In Vars
                         Dim bk As New clsSetupBackup.bkJob
@@ -827,10 +827,10 @@ Public Class frmSync
                     ComandoSaggio.Add(strMsg & "$" & wBkCfg.bkjobList.Count)
                     ComandoSaggio.Add(String.Join("$", wBkCfg.getIdRisorsaList.ToArray))
 
-                Case clsSaggio.comandi.getutente
+                Case clsSaggio.cmd.sendHttpGet
                     Dim vRet As String = Http.HttpGet("t=" & HttpCmd.IDtoken & Vars(0))
                     ComandoSaggio.Add(strMsg & "$" & vRet)
-                Case clsSaggio.comandi.ReloadClientConfig
+                Case clsSaggio.cmd.doReloadConfig
                     Log.Write("DO RELOAD CONFIG", "", Log.TipoErrore.Info)
                     reloadConfig()
                     If HttpCmd Is Nothing Then
