@@ -405,6 +405,7 @@ Partial Class frmSync
         Me.Controls.Add(Me.btnLinkStatoBk)
         Me.Controls.Add(Me.btnStatoAgg)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.ShowInTaskbar = False
         Me.MainMenuStrip = Me.mnuMain
         Me.MaximizeBox = False
         Me.Name = "frmSync"
