@@ -25,7 +25,8 @@
 '   list.<e|i>.<id>=<line>    exclude/include lists (c=703/704/705)
 '   clientinfo.<idpc>=<m1>;<m2>;<m3>;<m4>;<m5>;<m6>   (c=80)
 '   report=<r>;<i>;<e>;<b>    end of a job (c=51);  out.<r>.<i>=<line>  its rsync output (c=50)
-' Reports with r=1 are listed by statoagg.php, those with r=2 by statoback.php (as c=900's r).
+' statoagg.php lists the reports of update jobs (r, the job's TipoJob, 200 or more), statoback.php
+' the others.
 Imports System.IO
 Imports System.Net
 Imports System.Text
@@ -65,7 +66,7 @@ Module ControlServer
             Return
         End If
         If percorso.EndsWith("statoagg.php") Or percorso.EndsWith("statoback.php") Then
-            Invia(ctx, Pagina(righe, If(percorso.EndsWith("statoagg.php"), "1", "2")), "text/html")
+            Invia(ctx, Pagina(righe, percorso.EndsWith("statoagg.php")), "text/html")
         ElseIf (q("c") = "900" Or q("c") = "901") And Tokens.Contains(q("t")) Then
             ctx.Response.Redirect(ctx.Request.Url.GetLeftPart(UriPartial.Authority) & If(q("c") = "900" And q("r") = "2", "/statoback.php", "/statoagg.php") & ctx.Request.Url.Query)
         Else
@@ -173,11 +174,11 @@ Module ControlServer
         Return "998:comando sconosciuto " & c
     End Function
 
-    Private Function Pagina(righe As List(Of String), r As String) As String
-        Dim sb As New StringBuilder("<html><body><h3>" & If(r = "1", "Stato degli aggiornamenti", "Stato dei backup") & "</h3><table><tr><th>id</th><th>esito</th><th>blocchi</th></tr>")
+    Private Function Pagina(righe As List(Of String), aggiornamenti As Boolean) As String
+        Dim sb As New StringBuilder("<html><body><h3>" & If(aggiornamenti, "Stato degli aggiornamenti", "Stato dei backup") & "</h3><table><tr><th>id</th><th>esito</th><th>blocchi</th></tr>")
         For Each rep In Valori(righe, "report")
             Dim f() As String = rep.Split(";"c)
-            If f(0) = r Then sb.Append("<tr><td>" & f(1) & "</td><td>" & f(2) & "</td><td>" & f(3) & "</td></tr>")
+            If (Val(f(0)) >= 200) = aggiornamenti Then sb.Append("<tr><td>" & f(1) & "</td><td>" & f(2) & "</td><td>" & f(3) & "</td></tr>")
         Next
         Return sb.Append("</table></body></html>").ToString
     End Function
