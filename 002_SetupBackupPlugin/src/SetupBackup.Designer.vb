@@ -123,7 +123,6 @@ Partial Class SetupBackup
         '
         'NUOVOToolStripMenuItem
         '
-        Me.NUOVOToolStripMenuItem.Enabled = False
         Me.NUOVOToolStripMenuItem.Name = "NUOVOToolStripMenuItem"
         Me.NUOVOToolStripMenuItem.Size = New System.Drawing.Size(219, 22)
         Me.NUOVOToolStripMenuItem.Text = "NUOVO"

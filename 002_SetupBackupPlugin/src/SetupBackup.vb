@@ -25,8 +25,8 @@ Public Class SetupBackup
         Public Flag2Update As Boolean
 
         Public Sub New()
-            ' Used by GetCurrentJob when bkj is empty. This is the only constructor path that
-            ' marks a job valid without a path.
+            ' Used by NUOVO for a new path, and by GetCurrentJob when bkj is empty. This is the
+            ' only constructor path that marks a job valid without a path.
             Riga = 0 : idRisorsa = 0 : Path = "" : Cron = "* * * * *" : Tipo = 1 : NumMod = 5 : NumSec = 1 : ListIndex = -1
             isValid = True
             Flag2Update = False
@@ -273,6 +273,8 @@ Public Class SetupBackup
             ErrorProvider1.SetError(cmbPath, "Errore salvando i dati:" & resp)
             Exit Sub
         End If
+        ' A new path (id 0) gets its id from the reply "001:;<id>".
+        If obkj.idRisorsa = 0 Then obkj.idRisorsa = CvType.SafeInt(resp.Substring(4).Split(";"c)(1), 0)
 
         If Not SendTvData(lvExc, "e", obkj.idRisorsa) Then
             ErrorProvider1.SetError(cmbPath, "Errore salvando i dati delle esclusioni")
@@ -284,6 +286,8 @@ Public Class SetupBackup
             Exit Sub
         End If
 
+        ' A saved new path takes its place in cmbPath.
+        If obkj.ListIndex < 0 Then obkj.ListIndex = cmbPath.Items.Add(obkj.Path) : index2edit = obkj.ListIndex : cmbPath.SelectedIndex = index2edit
         obkj.Flag2Update = False
         Me.DatiJobModificati = False
         ToolStripStatusLabel1.Text = "le impostazioni del backup sono aggiornate..."
@@ -457,13 +461,12 @@ Public Class SetupBackup
             Exit Sub
         End If
         SetupIface()
+        DownLoadListe()
         LoadInfoAdd()
     End Sub
 
     Private Sub cmbPath_SelectedValueChanged(sender As Object, e As EventArgs) Handles cmbPath.SelectedValueChanged
         SetupIface()
-        ' Any change of the selected value marks the current job as modified.
-        touchData()
     End Sub
 
     Private Sub cmbPath_TextChanged(sender As Object, e As EventArgs) Handles cmbPath.TextChanged
@@ -528,6 +531,10 @@ Public Class SetupBackup
     End Sub
 
     Private Sub RILEGGIToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles RILEGGIToolStripMenuItem1.Click
+        ' Unsaved edits are dropped and everything is read again from the server.
+        DatiJobModificati = False
+        bkj.Clear()
+        If IsItOnline() Then LoadInfoAdd()
     End Sub
 
     Private Sub AGGIORNAToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AGGIORNAToolStripMenuItem.Click
@@ -537,6 +544,15 @@ Public Class SetupBackup
     End Sub
 
     Private Sub NUOVOToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NUOVOToolStripMenuItem.Click
+        ' The new job keeps ListIndex -1, which matches the empty selection, and id 0 until saved.
+        DatiJobModificati = False
+        cmbPath.SelectedIndex = -1
+        cmbPath.Text = ""
+        bkj.Add(New BackupJob())
+        LoadInfoAdd()
+        lvExc.Items.Clear()
+        lvInc.Items.Clear()
+        EnableInsertOnly()
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
