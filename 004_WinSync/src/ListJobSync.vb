@@ -11,7 +11,7 @@ Public Class ListJobSync
     End Sub
     ''' <summary>
     ''' Arriva una linea di comando di questo tipo:
-    ''' 200:jobName:timeout:LastexitCode:LastStartJob:LastEndJob:NextStartJob:LocalPath:RemotePath:Options:
+    ''' 200:Numero;IDaggio;Descrizione;Versione;VersioneOnLine;RelBetaOnLine;TipoJob;Firma;Modulo;CronTab;UpToDate;LastExitCode;Applicato;MetaLicense;ServicePath;RepoVers;UploadRsyncParams;IsNewReadme
     ''' </summary>
     ''' <param name="linea"></param>
     ''' <remarks></remarks>

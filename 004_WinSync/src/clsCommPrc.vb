@@ -375,7 +375,7 @@ Public Class clsCommPrc
             Dim rispostaServer As String = Http.HttpGet(cmd.ToString)
             Dim ris() As String = rispostaServer.Split(";")
             If (ris.Length > 0) And rispostaServer.StartsWith("001:") Then
-                Dim stato = CvType.SafeInt(ris(1), 0)
+                _ClientBlock = CvType.SafeInt(ris(1), 0)
 
                 Return True
             Else
@@ -837,7 +837,7 @@ Public Class clsCommPrc
         Return cmd
     End Function
 
-    Private Function GetIncludeExcludeBackup(job As JobSync) As Boolean
+    Public Function GetIncludeExcludeBackup(job As JobSync) As Boolean
         Try
             Dim PathExFile As String = MyUniqueIdFile("ex", job)
             Dim PathInFile As String = MyUniqueIdFile("inc", job)

@@ -23,7 +23,7 @@ Public Class clsZip4
         Try
             Dim str_Dir As String
             Dim pathWithoutDrive As String = GetPathWithoutDrive(strStart)
-            Dim zPath As String = IO.Path.Combine(Root2Backup, pathWithoutDrive)
+            Dim zPath As String = IO.Path.Combine(Root2Backup, pathWithoutDrive.TrimStart("/"c))
             ' Anything after the last dot in a folder name is dropped; for example, "v1.2" gives
             ' "v1.7z".
             Dim BaseDir As String = IO.Path.GetFileNameWithoutExtension(strStart)

@@ -400,6 +400,7 @@ Public Class frmSync
             wp = WPlugs.GetPluginByFirma(Job.Firma)
             If wp Is Nothing = False Then
                 wp.FlagMenu = True
+                ResetMenuAppAgg()
                 If Job.LastExitCode = 0 Then
                     msg = "Aggiornamento:" & Job.Descrizione & " " & Job.Versione & " ricevuto, tutto pronto per l' applicazione."
                 Else
