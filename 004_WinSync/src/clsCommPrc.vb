@@ -689,7 +689,7 @@ Public Class clsCommPrc
                 sb.Append(PathAdd)
                 Exit Sub
             End If
-            If Not (sb.ToString.EndsWith("/") Or sb.ToString.EndsWith("\")) Then sb.Append(Separatore)
+            If Not (sb.ToString.EndsWith("/") Or sb.ToString.EndsWith("\") Or sb.ToString.EndsWith("::")) Then sb.Append(Separatore)
             sb.Append(IIf(PathAdd.StartsWith("/") Or PathAdd.StartsWith("\"), PathAdd.Substring(1), PathAdd))
         End If
     End Sub
