@@ -130,7 +130,7 @@ Public Class JobSync
         End Try
         If Not ok And LastExitCode = 0 Then LastExitCode = -1
         If Not ok And (TipoJob = 4 Or TipoJob = 5) Then DimenticaModifiche()
-        ParentCmd.SendToHttpResponse(Uscita.ToString, IIf(TipoJob >= 200, 1, 2), IDaggio, LastExitCode)
+        ParentCmd.SendToHttpResponse(Uscita.ToString, TipoJob, IDaggio, LastExitCode)
         Log.Write("Fine job " & IDaggio & " exit code:" & LastExitCode, "JobSync", Log.TipoErrore.Info)
         If UpToDate = updAggExe.InEsecuzione Then UpToDate = IIf(ok, updAggExe.NonInEsecuzione, updAggExe.DaRipetere)
         Threading.Interlocked.Decrement(ProcessRunning)
