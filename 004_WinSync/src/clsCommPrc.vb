@@ -702,7 +702,7 @@ Public Class clsCommPrc
         Dim incrbkBack As String = ""
         DestinazioneRemotaListaDir.Clear()
         Dim isRestoreLike4Param As Boolean = (job.TipoJob = 2 Or job.TipoJob = 3 Or job.TipoJob = 5 Or job.TipoJob = 6) And (TipoAuth = 1 Or TipoAuth = 2)
-        Dim listServPath() As String = GetPathWithoutDrive(pathInclude).Split("\")
+        Dim listServPath() As String = GetPathWithoutDrive(pathInclude).Split({"\"c, "/"c})
         Dim defferenzialBK = New System.Text.StringBuilder()
         For Each Sp As String In listServPath
             If Sp.Length > 0 Then

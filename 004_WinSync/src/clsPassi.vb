@@ -151,7 +151,7 @@ Public Class clsPassi
 
         '' comando 204 
         ' Pass cmd=7, t=<token>, [c=id_contratto], <id aggiornamento>, <id del passo>
-        Dim TheData As String = Job.Http.HttpGet("t=" & Job.ParentCmd.IDtoken & "&c=7&i=" & IDaggio.ToString & "&pp=" & IDpasso.ToString & "&tag=" & IDriga & "." & nomeFile)
+        Dim TheData As String = Job.Http.HttpGet("t=" & Job.ParentCmd.IDtoken & "&c=7&i=" & Job.IDaggio.ToString & "&pp=" & IDpasso.ToString & "&tag=" & IDriga & "." & nomeFile)
         ' The request sends t=token, c=7, i=IDaggio, pp=IDpasso and tag="<IDriga>.<name>", for
         ' example tag=12.cfg. On a failed call HttpGet returns "", which fails this check with an
         ' empty text after "->".
