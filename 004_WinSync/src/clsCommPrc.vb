@@ -375,7 +375,7 @@ Public Class clsCommPrc
             Dim rispostaServer As String = Http.HttpGet(cmd.ToString)
             Dim ris() As String = rispostaServer.Split(";")
             If (ris.Length > 0) And rispostaServer.StartsWith("001:") Then
-                Dim stato = CvType.SafeInt(ris(1), 0)
+                _ClientBlock = CvType.SafeInt(ris(1), 0)
 
                 Return True
             Else
@@ -689,7 +689,7 @@ Public Class clsCommPrc
                 sb.Append(PathAdd)
                 Exit Sub
             End If
-            If Not (sb.ToString.EndsWith("/") Or sb.ToString.EndsWith("\")) Then sb.Append(Separatore)
+            If Not (sb.ToString.EndsWith("/") Or sb.ToString.EndsWith("\") Or sb.ToString.EndsWith("::")) Then sb.Append(Separatore)
             sb.Append(IIf(PathAdd.StartsWith("/") Or PathAdd.StartsWith("\"), PathAdd.Substring(1), PathAdd))
         End If
     End Sub
@@ -702,7 +702,7 @@ Public Class clsCommPrc
         Dim incrbkBack As String = ""
         DestinazioneRemotaListaDir.Clear()
         Dim isRestoreLike4Param As Boolean = (job.TipoJob = 2 Or job.TipoJob = 3 Or job.TipoJob = 5 Or job.TipoJob = 6) And (TipoAuth = 1 Or TipoAuth = 2)
-        Dim listServPath() As String = GetPathWithoutDrive(pathInclude).Split("\")
+        Dim listServPath() As String = GetPathWithoutDrive(pathInclude).Split({"\"c, "/"c})
         Dim defferenzialBK = New System.Text.StringBuilder()
         For Each Sp As String In listServPath
             If Sp.Length > 0 Then
@@ -837,7 +837,7 @@ Public Class clsCommPrc
         Return cmd
     End Function
 
-    Private Function GetIncludeExcludeBackup(job As JobSync) As Boolean
+    Public Function GetIncludeExcludeBackup(job As JobSync) As Boolean
         Try
             Dim PathExFile As String = MyUniqueIdFile("ex", job)
             Dim PathInFile As String = MyUniqueIdFile("inc", job)
