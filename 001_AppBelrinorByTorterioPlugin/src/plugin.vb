@@ -33,6 +33,7 @@ Public Class Plugin
     ''' </summary>
     Public Function Aggiorna() As Integer Implements PluginAPI.IPlugin.Aggiorna
         Dim f As New VellaTia.ApplicaAggMgx
+        f.Firma = Firma
         f.ShowDialog()
         Return f.retCode
     End Function

@@ -4,6 +4,10 @@ Public NotInheritable Class ApplicaAggMgx
     ''' started.
     ''' </summary>
     Public Firma As Integer
+    ''' <summary>
+    ''' Exit code of the last update run, handed back to WinSync by the plug-in; 1 while no update
+    ''' was applied.
+    ''' </summary>
     Public retCode As Integer = 1
 
     Private BelrinorPath As String
@@ -166,7 +170,8 @@ Public NotInheritable Class ApplicaAggMgx
 #Region "EVENTI CLASSE AggiornaMgx"
 
     Private Sub Agg_EndAggiornamento(ByVal ExitCode As Integer) Handles Agg.EndAggiornamento
-        If (Not ExitCode) <> 0 Then
+        retCode = ExitCode
+        If ExitCode <> 0 Then
             lblInfo.BackColor = Color.Red
             lblInfo.ForeColor = Color.Yellow
         Else

@@ -160,9 +160,9 @@ Public Class PlugSetup
         ' P.P. Controlla lo stato della directory per l'installazione della procedura
         If BelrinorPath.Trim.Length > 0 Then
             ' Il backup, se in Belrinor deve essere escluso!
-            If txtDirRep.Text.ToLower.StartsWith(BelrinorPath.ToLower) AndAlso Not InEsclusione(txtDirRep.Text) Then
-                ' A backup folder inside the install folder is accepted only if that exact path is
-                ' among the exclusions.
+            If txtDirRep.Text.ToLower.StartsWith(BelrinorPath.ToLower) AndAlso Not InEsclusione(BelrinorRsync(txtDirRep.Text)) Then
+                ' A backup folder inside the install folder is accepted only if that exact path,
+                ' in the relative form the list holds, is among the exclusions.
                 ErrDataEntry.SetError(btnDirRep, "E' possibile specificare una destinazione per backup " & _
                                       "nell'ambito di Belrinor, solo se esclusa dalla copia.")
                 Exit Sub

@@ -25,6 +25,8 @@ Public Class clsRsyncTools
     Public Event RsyncOuputData(ByVal testo As String)
 
     Public comando_rsync, rsync_path, sorgente, destinazione As String
+    ''' <summary>Exit code of the last run's shell.</summary>
+    Public ExitCode As Integer
     Public DebugFlag As LivelloDebug
 
     Private LastResponseInfo As String
@@ -128,7 +130,7 @@ Public Class clsRsyncTools
                 RaiseEvent DebugMessages(TipoInfo.Info, comando_rsync)
             End If
             AddHandler myrsync.MessageOut, AddressOf RiceveRighe
-            myrsync.ExecuteWithEvents()
+            ExitCode = myrsync.ExecuteWithEvents()
             LastResponseInfo = myrsync.stdOutputBuffer
             If DebugFlag > LivelloDebug.Nessuno Then
                 RaiseEvent DebugMessages(TipoInfo.Info, LastResponseInfo)
