@@ -347,7 +347,7 @@ Public Class frmSync
 
 
     Private Sub InstallaChiavePubblicaToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InstallaChiavePubblicaToolStripMenuItem.Click
-        frmInstallKey.RsyncRoot = IO.Path.GetDirectoryName(HttpCmd.LocalRsyncCmd)
+        frmInstallKey.RsyncRoot = LocalRsyncPath()
         frmInstallKey.RsyncServerUrl = HttpCmd.UrlRsync
         frmInstallKey.Show(Me)
 

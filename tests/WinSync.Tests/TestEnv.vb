@@ -13,7 +13,7 @@ Imports System.Net.Sockets
 '                                    ' with these modules; writes Prg/rsync/repo/u1.pwd (mode 600)
 '     env.WriteConfig("idcontratto", "u1", ...)  ' Prg/WinSync.config: saggio=1, http_handle,
 '                                    ' retry_timeout=0, max_numTrials=2, then the given pairs
-'     env.StartWinSync()             ' mono WinSync.exe in Prg with MONO_IOMAP=all, stubs/ (cmd.exe)
+'     env.StartWinSync()             ' (its Process) mono WinSync.exe in Prg with MONO_IOMAP=all, stubs/ (cmd.exe)
 '                                    ' on PATH, HOME=Folder/home, RSYNC_PORT=env.RsyncPort
 '     env.Saggio(2)                  ' writes WinSync.in ("<id>$2", then the values), returns the
 '                                    ' lines of the WinSync.out that answers it
@@ -66,15 +66,15 @@ Public Class TestEnv
         WriteConfigFile(Path.Combine(Prg, "WinSync.config"), tutte.ToArray())
     End Sub
 
-    Public Sub StartWinSync()
+    Public Function StartWinSync() As Process
         Dim psi As ProcessStartInfo = Info("mono", "WinSync.exe")
         psi.WorkingDirectory = Prg
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         psi.EnvironmentVariables("PATH") = Root & "/stubs:" & Environment.GetEnvironmentVariable("PATH")
         psi.EnvironmentVariables("HOME") = Path.Combine(Folder, "home")
         If RsyncPort > 0 Then psi.EnvironmentVariables("RSYNC_PORT") = RsyncPort
-        Avvia(psi, 0)
-    End Sub
+        Return Avvia(psi, 0)
+    End Function
 
     Public Function Saggio(comando As Integer, ParamArray valori() As String) As String()
         Dim fileIn As String = Path.Combine(Prg, "WinSync.in")
@@ -154,13 +154,14 @@ Public Class TestEnv
     End Function
 
     ' Starts a process whose output is read and dropped; with a port, waits until it listens there.
-    Private Sub Avvia(psi As ProcessStartInfo, porta As Integer)
+    Private Function Avvia(psi As ProcessStartInfo, porta As Integer) As Process
         Dim p As Process = Process.Start(psi)
         Processi.Add(p)
         p.BeginOutputReadLine()
         p.BeginErrorReadLine()
         If porta > 0 AndAlso Not Attendi(Function() Ascolta(porta), 20) Then Throw New TimeoutException(psi.FileName & " does not listen on " & porta)
-    End Sub
+        Return p
+    End Function
 
     Private Shared Function Ascolta(porta As Integer) As Boolean
         Try
