@@ -111,7 +111,6 @@ Public Class frmSync
 
     Private Sub RestoreMe()
         Me.NotifyIcon1.Visible = False
-        Me.ShowInTaskbar = True
         Me.WindowState = FormWindowState.Normal
     End Sub
 
