@@ -111,7 +111,6 @@ Public Class frmSync
 
     Private Sub RestoreMe()
         Me.NotifyIcon1.Visible = False
-        Me.ShowInTaskbar = True
         Me.WindowState = FormWindowState.Normal
     End Sub
 
@@ -347,7 +346,7 @@ Public Class frmSync
 
 
     Private Sub InstallaChiavePubblicaToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InstallaChiavePubblicaToolStripMenuItem.Click
-        frmInstallKey.RsyncRoot = IO.Path.GetDirectoryName(HttpCmd.LocalRsyncCmd)
+        frmInstallKey.RsyncRoot = LocalRsyncPath()
         frmInstallKey.RsyncServerUrl = HttpCmd.UrlRsync
         frmInstallKey.Show(Me)
 
