@@ -346,7 +346,7 @@ Public Class frmSync
 
 
     Private Sub InstallaChiavePubblicaToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles InstallaChiavePubblicaToolStripMenuItem.Click
-        frmInstallKey.RsyncRoot = LocalRsyncPath()
+        frmInstallKey.RsyncRoot = IO.Path.GetDirectoryName(HttpCmd.LocalRsyncCmd)
         frmInstallKey.RsyncServerUrl = HttpCmd.UrlRsync
         frmInstallKey.Show(Me)
 
