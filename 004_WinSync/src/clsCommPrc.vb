@@ -957,8 +957,9 @@ Public Class clsCommPrc
         Dim mytargetSRC As New System.Text.StringBuilder()
         Dim targetDST As String
         Dim cmd As New System.Text.StringBuilder
+        Dim remoto As Boolean = (job.TipoJob = 2 Or job.TipoJob = 3 Or job.TipoJob = 5) And (TipoAuth = 1 Or TipoAuth = 2)
 
-        If (job.TipoJob = 2 Or job.TipoJob = 3) And (TipoAuth = 1 Or TipoAuth = 2) Then
+        If remoto Then
             cmd.Append(BuildPathServerComune(_RemoteBackupServer.Trim))
             AppendPathToSb(cmd, _RemoteBackupRoot.Replace("\", "/").Trim)
             If _IDcontratto.Length > 0 Then
@@ -1014,11 +1015,11 @@ Public Class clsCommPrc
         End If
         If ListOnly Then
             Return LocalRsyncCmd() & " -av --list-only " & IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString, "") &
-                ConvWinPath2CgwPathInPar(_OpzioniAggPrg2) & " " & OpzioniSicurezza() &
+                ConvWinPath2CgwPathInPar(_OpzioniAggPrg2) & " " & IIf(remoto, OpzioniSicurezza(), "") &
                 ApiciInPath(mytargetSRC.ToString)
         Else
-            Return LocalRsyncCmd() & " -avz --delete --partial " & IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString, "") &
-                ConvWinPath2CgwPathInPar(_OpzioniAggPrg2) & " " & OpzioniSicurezza() &
+            Return LocalRsyncCmd() & " -avzr --delete --partial " & IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString, "") &
+                ConvWinPath2CgwPathInPar(_OpzioniAggPrg2) & " " & IIf(remoto, OpzioniSicurezza(), "") &
                 ApiciInPath(mytargetSRC.ToString) & " " & ApiciInPath(ExpandDriveCw(targetDST, "c"))
         End If
 

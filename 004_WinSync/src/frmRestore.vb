@@ -485,7 +485,7 @@ Public Class frmRestore
         End If
 
         If IO.File.Exists(IO.Path.Combine(g.LocalRsyncRepo, TEMP_ELENCO)) = False Then
-            orgParam = ""
+            orgParam = IIf(demoMode, " --dry-run ", "")
         End If
 
         cmdToRun = Job.ParentCmd.getRestoreParteComune(Job, False, orgParam, destParam)
@@ -526,7 +526,7 @@ Public Class frmRestore
 
         End If
 
-        If lv1.CheckedItems.Count = 0 And CountCheckedNodesTree(tv1) = 0 Then
+        If Not chkByFile.Checked And lv1.CheckedItems.Count = 0 And CountCheckedNodesTree(tv1) = 0 Then
             _lastMsg = "Per favore, selezionare cosa ripristinare!"
             If _SaggioMode = False Then
                 MsgBox(_lastMsg, vbCritical, "ATTENZIONE")

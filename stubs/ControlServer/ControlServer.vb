@@ -20,7 +20,8 @@
 ' Kept (written by the server, may also be given):
 '   pc=<idpc>;<name>          registered pcs (c=0 adds one; login needs contratto and a listed pc)
 '   path=<id>;<path>;<tipo>;<nummod>;<numsec>;<cron>;<status>   backup paths (c=701/702); each is
-'       also a backup job in c=1 (IDaggio id, TipoJob tipo, Modulo the path without drive,
+'       also a backup job in c=1 (IDaggio id, TipoJob tipo, Modulo where the backup keeps it for
+'       the restore: the path without drive, under bkpLocale/ for the local kinds 1 and 4;
 '       CronTab cron, ServicePath path)
 '   list.<e|i>.<id>=<line>    exclude/include lists (c=703/704/705)
 '   clientinfo.<idpc>=<m1>;<m2>;<m3>;<m4>;<m5>;<m6>   (c=80)
@@ -109,8 +110,10 @@ Module ControlServer
                 Dim n As Integer = lavori.Count
                 For Each p In Valori(righe, "path")
                     Dim f() As String = p.Split(";"c)
+                    Dim modulo As String = f(1).Substring(f(1).IndexOf(":") + 1)
+                    If f(2) = "1" Or f(2) = "4" Then modulo = "bkpLocale/" & modulo.TrimStart("/"c, "\"c)
                     n += 1
-                    lavori.Add("200:" & String.Join(";", n, f(0), f(1), "", "", 0, f(2), 0, f(1).Substring(f(1).IndexOf(":") + 1), f(5), 0, 0, 0, "", f(1), "", "", 0))
+                    lavori.Add("200:" & String.Join(";", n, f(0), f(1), "", "", 0, f(2), 0, modulo, f(5), 0, 0, 0, "", f(1), "", "", 0))
                 Next
                 For Each j In lavori
                     Dim f() As String = j.Split(";"c)
