@@ -18,13 +18,6 @@ Public Class JobSyncTests
         Return srv
     End Function
 
-    Private Shared Function Scrivi(cartella As String, ParamArray nomi() As String) As String
-        For Each n In nomi
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(cartella, n)))
-            File.WriteAllText(Path.Combine(cartella, n), n)
-        Next
-        Return cartella
-    End Function
 
     Private Shared Function Server(env As TestEnv) As String
         Return File.ReadAllText(env.ServerFile)
@@ -33,7 +26,7 @@ Public Class JobSyncTests
     <Fact>
     Public Sub UpdateDownloadsTheModuleAndLeavesThePackageForItsPlugin()
         Using env As New TestEnv()
-            Scrivi(Path.Combine(env.Folder, "srv", "repo", "modA"), "a.txt", "sub/b.txt")
+            TestEnv.WriteFiles(Path.Combine(env.Folder, "srv", "repo", "modA"), "a.txt", "sub/b.txt")
             Avvia(env, "bk", "job=200:1;11;Agg;1.2;1.2;0;200;100;modA;* * * * *;0;0;0;;;;;0")
             Assert.True(env.WaitSts("202$11$1.2$0$0"))
             Assert.True(File.Exists(Path.Combine(env.Folder, "localrepo", "modA", "sub", "b.txt")))
@@ -48,7 +41,7 @@ Public Class JobSyncTests
     <Fact>
     Public Sub UpdateRunsItsCustomStepsWithTheirResources()
         Using env As New TestEnv()
-            Scrivi(Path.Combine(env.Folder, "srv", "repo", "modA"), "sub/b.txt", "sub/b2.txt")
+            TestEnv.WriteFiles(Path.Combine(env.Folder, "srv", "repo", "modA"), "sub/b.txt", "sub/b2.txt")
             Avvia(env, "bk", "job=200:1;11;Agg;1.2;1.2;0;200;100;modA;* * * * *;0;0;0;;;;;0",
                   "steps.11=203:0;1;1;-avzi --exclude-from={dw:excl} ;sub;dsub;0;0;1;5;0;0",
                   "steps.11=203:0;1;2;{testfile:manca} -avzi;;salta;0;0;2;6;0;0",
@@ -65,7 +58,7 @@ Public Class JobSyncTests
     <Fact>
     Public Sub LocalBackupCopiesThePathIntoTheLocalBackupRoot()
         Using env As New TestEnv()
-            Dim dati As String = Scrivi(Path.Combine(env.Folder, "dati"), "f.txt", "sub/g.txt", "tmp/x.txt")
+            Dim dati As String = TestEnv.WriteFiles(Path.Combine(env.Folder, "dati"), "f.txt", "sub/g.txt", "tmp/x.txt")
             Avvia(env, "bk", "path=101;" & dati & ";1;5;1;0 0 1 1 *;0", "list.e.101=" & dati & "/tmp")
             env.Saggio(4, "101")
             Assert.True(env.WaitSts("102$101$0"))
@@ -79,8 +72,8 @@ Public Class JobSyncTests
     <Fact>
     Public Sub RemoteBackupsSendThePathAndItsZipArchives()
         Using env As New TestEnv()
-            Dim d2 As String = Scrivi(Path.Combine(env.Folder, "d2"), "f.txt", "sub/g.txt")
-            Dim d3 As String = Scrivi(Path.Combine(env.Folder, "d3"), "f.txt", "sub/g.txt")
+            Dim d2 As String = TestEnv.WriteFiles(Path.Combine(env.Folder, "d2"), "f.txt", "sub/g.txt")
+            Dim d3 As String = TestEnv.WriteFiles(Path.Combine(env.Folder, "d3"), "f.txt", "sub/g.txt")
             Dim srv As String = Avvia(env, "bk", "path=102;" & d2 & ";2;5;1;0 0 1 1 *;0", "path=103;" & d3 & ";3;5;1;0 0 1 1 *;0")
             env.Saggio(4, "102")
             Assert.True(env.WaitSts("102$102$0"))
@@ -98,7 +91,7 @@ Public Class JobSyncTests
     <Fact>
     Public Sub OnLineBackupSendsOnlyTheFilesChangedSinceTheLastRun()
         Using env As New TestEnv()
-            Dim d5 As String = Scrivi(Path.Combine(env.Folder, "d5"), "f.txt", "sub/g.txt")
+            Dim d5 As String = TestEnv.WriteFiles(Path.Combine(env.Folder, "d5"), "f.txt", "sub/g.txt")
             Dim copia As String = Avvia(env, "bk", "path=105;" & d5 & ";5;5;1;0 0 1 1 *;0") & "/bk/u1" & d5
             env.Saggio(4, "105")
             Assert.True(env.WaitSts("102$105$0"))
@@ -106,7 +99,7 @@ Public Class JobSyncTests
             File.WriteAllText(d5 & "/f.txt", "nuovo")
             Threading.Thread.Sleep(1000)
             env.Saggio(4, "105")
-            Assert.True(Attendi(Function() Server(env).Split(vbLf).Count(Function(l) l.StartsWith("report=5;105;0;")) = 2))
+            Assert.True(TestEnv.WaitFor(Function() Server(env).Split(vbLf).Count(Function(l) l.StartsWith("report=5;105;0;")) = 2))
             Assert.Equal("nuovo", File.ReadAllText(copia & "/f.txt"))
             Assert.False(File.Exists(copia & "/sub/g.txt"))
         End Using
@@ -115,7 +108,7 @@ Public Class JobSyncTests
     <Fact>
     Public Sub UploadSendsTheServicePathToTheUploadServer()
         Using env As New TestEnv()
-            Dim d As String = Scrivi(Path.Combine(env.Folder, "d"), "f.txt", "sub/g.txt")
+            Dim d As String = TestEnv.WriteFiles(Path.Combine(env.Folder, "d"), "f.txt", "sub/g.txt")
             Dim srv As String = Avvia(env, "bk", "job=200:1;301;Up;;;0;300;0;upl/dest;0 0 1 1 *;0;0;0;;" & d & ";;--exclude=sub;0")
             env.Saggio(11, "301")
             Assert.True(env.WaitSts("202$301$$0$0"))
@@ -130,7 +123,7 @@ Public Class JobSyncTests
     <Fact>
     Public Sub FailedRunIsToRepeatAndBadLineIsBlocked()
         Using env As New TestEnv()
-            Dim d As String = Scrivi(Path.Combine(env.Folder, "d"), "f.txt")
+            Dim d As String = TestEnv.WriteFiles(Path.Combine(env.Folder, "d"), "f.txt")
             Avvia(env, "altro", "path=102;" & d & ";2;5;1;0 0 1 1 *;0", "job=200:2;7;Rotto;1;1;x;200;0;m;* * * * *;0;0;0;;;;;0")
             env.Saggio(4, "102")
             Assert.True(env.WaitSts("102$102$5"))
@@ -145,7 +138,7 @@ Public Class JobSyncTests
     <Fact>
     Public Sub BlockStatusStopsTheJobs()
         Using env As New TestEnv()
-            Scrivi(Path.Combine(env.Folder, "srv", "repo", "modA"), "a.txt")
+            TestEnv.WriteFiles(Path.Combine(env.Folder, "srv", "repo", "modA"), "a.txt")
             env.StartServer("contratto=u1" & vbLf & "pc=1;pc1" & vbLf & "block=3" & vbLf &
                             "job=200:1;11;Agg;1.2;1.2;0;200;100;modA;* * * * *;0;0;0;;;;;0" & vbLf)
             env.WriteConfig("idcontratto", "u1", "idpc", "1", "ssh_ok", "10")
@@ -173,11 +166,4 @@ Public Class JobSyncTests
         Assert.True(forzato.Scaduto)
     End Sub
 
-    Private Shared Function Attendi(condizione As Func(Of Boolean)) As Boolean
-        For i = 1 To 300
-            If condizione() Then Return True
-            Threading.Thread.Sleep(200)
-        Next
-        Return False
-    End Function
 End Class

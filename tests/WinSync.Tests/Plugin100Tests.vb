@@ -19,17 +19,17 @@ Public Class Plugin100Tests
         ' Last on PATH: stubs/rsync, a folder, would hide Debian's rsync from Process.Start.
         Environment.SetEnvironmentVariable("PATH", Percorsi & ":" & TestEnv.Root & "/stubs")
         For Each d In {"rsync/repo", "dati", "logs"}
-            If Not Directory.Exists(Host(d)) Then Made.Add(Host(d.Split("/"c)(0)))
-            Directory.CreateDirectory(Host(d))
+            If Not Directory.Exists(TestEnv.HostPath(d)) Then Made.Add(TestEnv.HostPath(d.Split("/"c)(0)))
+            Directory.CreateDirectory(TestEnv.HostPath(d))
         Next
-        File.Copy(TestEnv.Root & "/stubs/rsync/rsync.exe", Host("rsync/rsync.exe"), True)
+        File.Copy(TestEnv.Root & "/stubs/rsync/rsync.exe", TestEnv.HostPath("rsync/rsync.exe"), True)
         Dim ds As New DataSet
         ds.Tables.Add("pack100")
         For Each k In {"vatt", "aguid", "flagupd"}
             ds.Tables(0).Columns.Add(k, GetType(String))
         Next
         ds.Tables(0).Rows.Add("2.1", "7", "1")
-        ds.WriteXml(Host("dati/pack100"), XmlWriteMode.WriteSchema)
+        ds.WriteXml(TestEnv.HostPath("dati/pack100"), XmlWriteMode.WriteSchema)
         ' A Belrinor folder with its local data, and an update that brings its own data folder.
         Scrivi(Path.Combine(Bel, "inst", "config.srv"), "srv")
         Scrivi(Path.Combine(Bel, "app.exe"), "v1")
@@ -53,9 +53,6 @@ Public Class Plugin100Tests
         Environment.SetEnvironmentVariable("PATH", Percorsi)
     End Sub
 
-    Private Shared Function Host(nome As String) As String
-        Return Path.Combine(Application.StartupPath, nome)
-    End Function
 
     Private Shared Sub Scrivi(f As String, testo As String)
         Directory.CreateDirectory(Path.GetDirectoryName(f))

@@ -29,35 +29,26 @@ Public Class RestoreTests
     ' under <contract>/<path>; then the jobs as WinSync reads them from the server (its g reads
     ' WinSync.config in the test host's folder, read afresh here).
     Private Function Lavori() As List(Of WinSync.JobSync)
-        Directory.CreateDirectory(Host("rsync/repo"))
-        Directory.CreateDirectory(Host("logs"))
-        File.Copy(TestEnv.Root & "/stubs/rsync/rsync.exe", Host("rsync/rsync.exe"), True)
+        Directory.CreateDirectory(TestEnv.HostPath("rsync/repo"))
+        Directory.CreateDirectory(TestEnv.HostPath("logs"))
+        File.Copy(TestEnv.Root & "/stubs/rsync/rsync.exe", TestEnv.HostPath("rsync/rsync.exe"), True)
         Dim srv As String = Path.Combine(Env.Folder, "srv")
         Env.StartRsyncd("u1", "pw", "bk=" & srv)
-        File.Copy(Path.Combine(Env.Prg, "rsync", "repo", "u1.pwd"), Host("rsync/repo/u1.pwd"), True)
-        TestEnv.Run("chmod", "600 """ & Host("rsync/repo/u1.pwd") & """")
+        File.Copy(Path.Combine(Env.Prg, "rsync", "repo", "u1.pwd"), TestEnv.HostPath("rsync/repo/u1.pwd"), True)
+        TestEnv.Run("chmod", "600 """ & TestEnv.HostPath("rsync/repo/u1.pwd") & """")
         Environment.SetEnvironmentVariable("PATH", Percorsi & ":" & TestEnv.Root & "/stubs")
         Environment.SetEnvironmentVariable("RSYNC_PORT", Env.RsyncPort)
         For Each copia In {Env.Folder & "/local/bkpLocale" & Env.Folder & "/d1", srv & "/u1" & Env.Folder & "/d5"}
-            Scrivi(copia, "f.txt", "sub/g.txt", "sub/deep/x/h.txt")
+            TestEnv.WriteFiles(copia, "f.txt", "sub/g.txt", "sub/deep/x/h.txt")
         Next
         Env.StartServer("contratto=u1" & vbLf & "pc=1;pc1" & vbLf & "config=201:1;127.0.0.1;bk;" & Env.Folder & "/local;1;1" & vbLf &
                         "path=1;" & Env.Folder & "/d1;1;5;1;0 0 1 1 *;0" & vbLf & "path=5;" & Env.Folder & "/d5;5;5;1;0 0 1 1 *;0" & vbLf)
-        TestEnv.WriteConfigFile(Host("WinSync.config"), "http_handle", Env.Handle, "idcontratto", "u1", "idpc", "1", "retry_timeout", "0", "max_numTrials", "2")
+        TestEnv.WriteConfigFile(TestEnv.HostPath("WinSync.config"), "http_handle", Env.Handle, "idcontratto", "u1", "idpc", "1", "retry_timeout", "0", "max_numTrials", "2")
         WinSync.g.OptSet = New WinSync.clsIni()
         Return New WinSync.clsCommPrc("u1", 1).Jobs
     End Function
 
-    Private Shared Function Host(nome As String) As String
-        Return Path.Combine(Application.StartupPath, nome)
-    End Function
 
-    Private Shared Sub Scrivi(cartella As String, ParamArray nomi() As String)
-        For Each n In nomi
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(cartella, n)))
-            File.WriteAllText(Path.Combine(cartella, n), n)
-        Next
-    End Sub
 
     Private Shared Function Ctl(f As Form, nome As String) As Object
         Return f.Controls.Find(nome, True)(0)
@@ -129,7 +120,7 @@ Public Class RestoreTests
         f.Close()
         ' Local backup: a file by name, unattended, back to its original place beside a newer file.
         Dim d1 As String = Directory.CreateDirectory(Path.Combine(Env.Folder, "d1")).FullName
-        Scrivi(d1, "mio.txt")
+        TestEnv.WriteFiles(d1, "mio.txt")
         File.WriteAllText(Path.Combine(d1, "f.txt"), "rovinato")
         f = New WinSync.frmRestore With {.JobUsed = jobs.Find(Function(j) j.IDaggio = 1), .SaggioMode = True}
         f.Show()

@@ -20,8 +20,9 @@ Imports System.Net.Sockets
 '     env.WaitSts("11")              ' True once WinSync.sts holds that line (60 s at most)
 '     env.Setting("idpc"), env.Log() ' a value of WinSync.config's defaults; WinSync's log text
 '   End Using                        ' kills what it started and deletes Folder
-' TestEnv.Run(program, args) runs a program and returns its output. Code run in the test process
-' sees the test host's Application.StartupPath: TestEnv.InHost(name, text) writes a file there
+' TestEnv.Run(program, args) runs a program and returns its output; WaitFor(condition, seconds)
+' polls it; WriteFiles(folder, names) writes files holding their own names. Code run in the test process
+' sees the test host's Application.StartupPath (HostPath(name)): TestEnv.InHost(name, text) writes a file there
 ' (text Nothing: deletes it) and returns its path; TestEnv.WriteConfigFile(file, pairs) writes a
 ' config in clsIni's format, e.g. WriteConfigFile(InHost(Application.ProductName & ".config", ""), ...).
 Public Class TestEnv
@@ -83,14 +84,14 @@ Public Class TestEnv
         File.Delete(fileOut)
         File.WriteAllLines(fileIn & ".tmp", New String() {NumMessaggio & "$" & comando}.Concat(valori))
         File.Move(fileIn & ".tmp", fileIn)
-        If Not Attendi(Function() File.Exists(fileOut) And Not File.Exists(fileIn), 60) Then Throw New TimeoutException("no WinSync.out for command " & comando)
+        If Not WaitFor(Function() File.Exists(fileOut) And Not File.Exists(fileIn), 60) Then Throw New TimeoutException("no WinSync.out for command " & comando)
         Threading.Thread.Sleep(200)
         Return File.ReadAllLines(fileOut)
     End Function
 
     Public Function WaitSts(riga As String, Optional secondi As Integer = 60) As Boolean
         Dim sts As String = Path.Combine(Prg, "WinSync.sts")
-        Return Attendi(Function() File.Exists(sts) AndAlso File.ReadAllLines(sts).Contains(riga), secondi)
+        Return WaitFor(Function() File.Exists(sts) AndAlso File.ReadAllLines(sts).Contains(riga), secondi)
     End Function
 
     Public Function Setting(chiave As String) As String
@@ -115,10 +116,23 @@ Public Class TestEnv
         End Using
     End Function
 
+    Public Shared Function HostPath(nome As String) As String
+        Return Path.Combine(Application.StartupPath, nome)
+    End Function
+
     Public Shared Function InHost(nome As String, Optional testo As String = Nothing) As String
-        Dim f As String = Path.Combine(Application.StartupPath, nome)
+        Dim f As String = HostPath(nome)
         If testo Is Nothing Then File.Delete(f) Else File.WriteAllText(f, testo)
         Return f
+    End Function
+
+    ' Writes each named file (subfolders made as needed) holding its own name; returns the folder.
+    Public Shared Function WriteFiles(cartella As String, ParamArray nomi() As String) As String
+        For Each n In nomi
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(cartella, n)))
+            File.WriteAllText(Path.Combine(cartella, n), n)
+        Next
+        Return cartella
     End Function
 
     Public Shared Sub WriteConfigFile(nomeFile As String, ParamArray coppie() As String)
@@ -159,7 +173,7 @@ Public Class TestEnv
         Processi.Add(p)
         p.BeginOutputReadLine()
         p.BeginErrorReadLine()
-        If porta > 0 AndAlso Not Attendi(Function() Ascolta(porta), 20) Then Throw New TimeoutException(psi.FileName & " does not listen on " & porta)
+        If porta > 0 AndAlso Not WaitFor(Function() Ascolta(porta), 20) Then Throw New TimeoutException(psi.FileName & " does not listen on " & porta)
         Return p
     End Function
 
@@ -173,7 +187,7 @@ Public Class TestEnv
         End Try
     End Function
 
-    Private Shared Function Attendi(condizione As Func(Of Boolean), secondi As Integer) As Boolean
+    Public Shared Function WaitFor(condizione As Func(Of Boolean), Optional secondi As Integer = 60) As Boolean
         Dim fine As Date = Date.Now.AddSeconds(secondi)
         Do Until condizione()
             If Date.Now > fine Then Return False
