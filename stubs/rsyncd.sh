@@ -5,6 +5,8 @@
 # daemon in the foreground, logging to <folder>/rsyncd.log. The client's matching password file is
 # rsync/repo/<user>.pwd in WinSync's folder, holding <password>, mode 600 (user = the contract, or
 # rsusername). Below port 873, set RSYNC_PORT=<port> for WinSync (see rsync/rsync.exe).
+# Each module gets a folder named after the user, as a backup server keeps one for each contract:
+# the remote backups create their folders below <module>/<contract>/.
 # As root it chroots into each module (rsyncd's default): without chroot, Debian's rsync 3.5.0 sends
 # no file of a --files-from pull (a restore) from a folder inside a module ("file has vanished").
 set -e
@@ -16,7 +18,7 @@ chmod 600 "$dir/rsyncd.secrets"
 {
   printf 'address = 127.0.0.1\nport = %s\nuse chroot = %s\nuid = %s\ngid = *\n' "$port" "$([ "$(id -u)" = 0 ] && echo yes || echo no)" "$(id -un)"
   for m in "$@"; do
-    mkdir -p "${m#*=}"
+    mkdir -p "${m#*=}/$user"
     printf '[%s]\n  path = %s\n  read only = no\n  auth users = %s\n  secrets file = %s\n' "${m%%=*}" "${m#*=}" "$user" "$dir/rsyncd.secrets"
   done
 } > "$dir/rsyncd.conf"

@@ -6,7 +6,7 @@ Public Class StartTests
     <Fact>
     Public Sub StartsConnectsAnswersAndCloses()
         Using env As New TestEnv()
-            env.StartServer("contratto=u1" & vbLf & "pc=1;pc1" & vbLf & "config=202:0;3;;;;10;0;" & vbLf)
+            env.StartServer("contratto=u1" & vbLf & "pc=1;pc1" & vbLf & "config=202:0;3;;;;10;0;127.0.0.1" & vbLf)
             env.WriteConfig("idcontratto", "u1", "idpc", "1", "ssh_ok", "10")
             env.StartWinSync()
             Assert.True(env.WaitSts("2"))
