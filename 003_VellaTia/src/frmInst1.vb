@@ -33,6 +33,7 @@ Public Class frmInst1
         Dim retMsg As String
         'Genera la riga di log della chiusura del plugin
         retMsg = HttpDataLink("&c=9")
+        _OnLine = False
         'Non intercetto eventuali errori in chiusura tanto se ne esce.
     End Sub
     Private Sub frmInst1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

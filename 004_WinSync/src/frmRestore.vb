@@ -430,9 +430,11 @@ Public Class frmRestore
     End Sub
 
     Private Sub tv1_AfterSelect(sender As Object, e As TreeViewEventArgs) Handles tv1.AfterSelect
-        ' Only mouse selections react. The first one downloads the listing instead of showing
+        ' Mouse selections react, and so does the first selection of the root however it comes
+        ' (Mono selects it by itself when the tree takes focus, so the user's click on it raises
+        ' nothing). While the tree is not downloaded it downloads the listing instead of showing
         ' files; later ones fill the list view from the node's Tag range.
-        If e.Action = TreeViewAction.ByMouse Then
+        If e.Action = TreeViewAction.ByMouse Or (Not TreeDownLoaded And e.Node.Parent Is Nothing) Then
             If Not TreeDownLoaded Then
                 RunDownloadFilesAsync()
             Else

@@ -112,6 +112,8 @@ Public Class frmSync
     Private Sub RestoreMe()
         Me.NotifyIcon1.Visible = False
         Me.WindowState = FormWindowState.Normal
+        ' Mono applies no WindowState to a tool window: Nascondi hides it, and this shows it again.
+        Me.Show()
     End Sub
 
     Protected Overrides ReadOnly Property CreateParams() As System.Windows.Forms.CreateParams
@@ -449,6 +451,8 @@ Public Class frmSync
     End Sub
     Private Sub NascondiQuestaFinestraToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles NascondiQuestaFinestraToolStripMenuItem.Click
         Me.WindowState = FormWindowState.Minimized
+        Me.Hide()
+        Me.NotifyIcon1.Visible = Not Saggio.Enabled
     End Sub
 
     Private Sub ChiudiWinSyncToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ChiudiWinSyncToolStripMenuItem.Click

@@ -49,6 +49,26 @@ Public Class MiscJobsTests
         TestEnv.InHost("WinSync.config")
     End Sub
 
+    ' W14: "Nascondi questa finestra" leaves only the tray icon, and the icon's menu brings the window
+    ' back (Mono applies no WindowState to frmSync, a tool window).
+    <Fact>
+    Public Sub HidesToTheTrayAndComesBack()
+        TestEnv.WriteConfigFile(TestEnv.InHost("WinSync.config", ""), "idcontratto", "u1", "idpc", "1", "ssh_ok", "10")
+        WinSync.g.OptSet = New WinSync.clsIni()
+        Dim f As New WinSync.frmSync
+        Try
+            f.Show()
+            Dim icona As NotifyIcon = GetType(WinSync.frmSync).GetProperty("NotifyIcon1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+            CType(f.MainMenuStrip.Items(0), ToolStripMenuItem).DropDownItems("NascondiQuestaFinestraToolStripMenuItem").PerformClick()
+            Assert.Equal({False, True}, {f.Visible, icona.Visible})
+            icona.ContextMenuStrip.Items("RipristinaToolStripMenuItem").PerformClick()
+            Assert.Equal({True, False}, {f.Visible, icona.Visible})
+        Finally
+            f.Dispose()
+            TestEnv.InHost("WinSync.config")
+        End Try
+    End Sub
+
     ' W10: frmInstallKey resolves the server, and with the key file chosen installs it into the
     ' rsync repo and ~/.ssh/id_rsa (mode 700 through cmd.exe's chmod), shows its message and closes.
     ' W11: RefreshKeyAccess (VerificaChiavePubblica) makes the contract's key 700 again.

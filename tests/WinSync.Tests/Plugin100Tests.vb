@@ -130,6 +130,8 @@ Public Class Plugin100Tests
         f.Show()
         CType(f.Controls.Find("btnCrea", True)(0), Button).PerformClick()
         f.Close()
+        ' Closing logged out (c=9): the next call logs in again.
+        Assert.StartsWith("205:", Helpers.HttpDataLink("&c=10&fi=100"))
         Assert.Equal("v1", File.ReadAllText(Path.Combine(repo, "app.exe")))
         Assert.True(File.Exists(Path.Combine(repo, "inst", "config.srv")))
         Assert.False(Directory.Exists(Path.Combine(repo, "dati")))

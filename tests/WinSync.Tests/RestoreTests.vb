@@ -92,13 +92,14 @@ Public Class RestoreTests
         Dim jobs = Lavori()
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         Dim altro As String = Path.Combine(Env.Folder, "altro")
-        ' Remote on-line backup: the first click on the tree lists it; the whole backup simulated,
+        ' Remote on-line backup: the first selection of the tree's root lists it, not only by mouse
+        ' (Mono selects the root by itself when the tree takes focus); the whole backup simulated,
         ' then a file of the list and a folder of the tree restored, to another folder.
         Dim f As New WinSync.frmRestore With {.JobUsed = jobs.Find(Function(j) j.IDaggio = 5)}
         f.Show()
         Clic(Ctl(f, "chkByFile"))
         Dim tv As TreeView = Ctl(f, "tv1")
-        Clic(tv, tv.Nodes(0))
+        tv.SelectedNode = tv.Nodes(0)
         Comando(f, "")
         Dim nSub As TreeNode = tv.Nodes(0).Nodes(0)
         Assert.Equal({"sub", "deep", "x"}, {nSub.Text, nSub.Nodes(0).Text, nSub.Nodes(0).Nodes(0).Text})
