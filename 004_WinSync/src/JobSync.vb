@@ -46,6 +46,8 @@ Public Class JobSync
     Private Contesto As Threading.SynchronizationContext
     Private Proc As ProcShell
     Private Uscita As New System.Text.StringBuilder
+    ' Il percorso completo dell'inclusione che il backup sta inviando (tipi 4 e 5: i suoi file modificati).
+    Private Inclusione As String = ""
 
     ''' <summary>
     ''' 200:Numero;IDaggio;Descrizione;Versione;VersioneOnLine;RelBetaOnLine;TipoJob;Firma;Modulo;CronTab;
@@ -181,7 +183,8 @@ Public Class JobSync
     End Function
 
     ''' <summary>
-    ''' dati\pack&lt;Firma&gt; per il plug-in: prima tabella, una riga con vatt, aguid, flagupd = 1.
+    ''' dati\pack&lt;Firma&gt; per il plug-in: prima tabella, una riga con vatt, aguid e flagupd, che
+    ''' torna a 1 (da applicare) solo se arriva un altro aggiornamento (vatt o aguid diversi).
     ''' </summary>
     Private Sub ScriviPack()
         Dim nf As String = Path.Combine(g.LocalCache, "pack" & Firma)
@@ -193,7 +196,8 @@ Public Class JobSync
         For Each k In {"vatt", "aguid", "flagupd"}
             If Not t.Columns.Contains(k) Then t.Columns.Add(k, GetType(String))
         Next
-        t.Rows(0)("vatt") = Versione : t.Rows(0)("aguid") = IDaggio : t.Rows(0)("flagupd") = "1"
+        If t.Rows(0)("vatt").ToString <> Versione Or t.Rows(0)("aguid").ToString <> IDaggio.ToString Then t.Rows(0)("flagupd") = "1"
+        t.Rows(0)("vatt") = Versione : t.Rows(0)("aguid") = IDaggio
         ds.WriteXml(nf, XmlWriteMode.WriteSchema)
     End Sub
 
@@ -201,14 +205,19 @@ Public Class JobSync
         Dim incl As New List(Of String), escl As New List(Of String)
         If Not ParentCmd.GetIncludeExcludeBackupSaggio(Me, incl, escl) Then Return False
         If incl.Count = 0 Then incl.Add(ServicePath)
+        ' Le voci relative, come le scrive il plug-in SetupBackup ("tmp/", "docs/sub/"), stanno sotto ServicePath.
+        incl = incl.ConvertAll(Function(x) If(Path.IsPathRooted(x), x, Path.Combine(ServicePath, x.TrimEnd("/"c))))
+        escl = escl.ConvertAll(Function(x) Path.Combine(ServicePath, x))
         If TipoJob = 4 Or TipoJob = 5 Then Osserva()
         Dim remoto As Boolean = (TipoJob = 2 Or TipoJob = 3 Or TipoJob = 5) And (ParentCmd.TipoAuth = 1 Or ParentCmd.TipoAuth = 2)
         For Each pth In incl
             Dim dirs As New List(Of String), parte1 As String = ""
+            Inclusione = pth
             Dim cmd As String = ParentCmd.getCmdBackup(Me, pth, escl, dirs, parte1)
             If cmd.Length = 0 Then Return False
             If remoto Then
-                CreaCartelleRemote(parte1, dirs)
+                ' Le cartelle remote si creano senza l'elenco dei file modificati.
+                CreaCartelleRemote(Text.RegularExpressions.Regex.Replace(parte1, "--files-from=\S+", ""), dirs)
                 If TipoJob = 3 Then
                     Dim z As New clsZip4 With {.Root2Backup = Path.Combine(ParentCmd.LocalBackupPathRoot, g.bkpRemoto_root), .GlobalPassw = g.ZipPassw}
                     If Not z.CompattaPath(pth) Then
@@ -286,24 +295,32 @@ Public Class JobSync
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' Le modifiche (relative a ServicePath) che stanno sotto l'inclusione in corso.
+    ''' </summary>
+    Private Function SottoInclusione(el As HashSet(Of String)) As List(Of String)
+        Dim radice As String = Inclusione.Replace("\", "/").TrimEnd("/"c) & "/"
+        Return el.Where(Function(rel) Path.Combine(ServicePath, rel).Replace("\", "/").StartsWith(radice)).ToList
+    End Function
+
     Public Function GetNumeroModifiche() As Integer
         Dim el = Elenco()
         SyncLock el
-            Return el.Count
+            Return SottoInclusione(el).Count
         End SyncLock
     End Function
 
     ''' <summary>
-    ''' I file e le cartelle modificati che esistono ancora, uno per riga (per rsync --files-from),
-    ''' relativi a ServicePath o completi.
+    ''' I file e le cartelle modificati sotto l'inclusione in corso che esistono ancora, uno per
+    ''' riga (per rsync --files-from), relativi all'inclusione o completi.
     ''' </summary>
     Public Function GetElencoFilesModificati(Relativi As Boolean) As String
         Dim el = Elenco()
         Dim righe As New List(Of String)
         SyncLock el
-            For Each rel In el
+            For Each rel In SottoInclusione(el)
                 Dim pieno As String = Path.Combine(ServicePath, rel)
-                If File.Exists(pieno) Or Directory.Exists(pieno) Then righe.Add(IIf(Relativi, rel, pieno))
+                If File.Exists(pieno) Or Directory.Exists(pieno) Then righe.Add(IIf(Relativi, pieno.Substring(Inclusione.TrimEnd("/"c, "\"c).Length + 1), pieno))
             Next
         End SyncLock
         Return String.Join(vbLf, righe) & vbLf
@@ -312,7 +329,7 @@ Public Class JobSync
     Public Sub ClearModificheOnLine()
         Dim el = Elenco()
         SyncLock el
-            el.Clear()
+            el.ExceptWith(SottoInclusione(el))
         End SyncLock
     End Sub
 #End Region

@@ -7,6 +7,9 @@ Imports System.IO
 Public Class clsIni
     Private DS As New DataSet
     Private mXmlFile As String
+    ' Jobs read and write settings from their own threads: each use of DS and of the file takes
+    ' this lock, one for every instance, since the plug-ins keep their own on the same file.
+    Private Shared ReadOnly Blocco As New Object
     Private _FlagSchema As Boolean = True
     Property FlagSchema As Boolean
         Set(ByVal value As Boolean)
@@ -24,45 +27,48 @@ Public Class clsIni
     Public Function GetSettings(Optional Category As String = "defaults",
                                  Optional Field As String = "default",
                                  Optional DefaultValue As String = "") As String
+        SyncLock Blocco
+            If Not DS.Tables.Contains(Category) Then
+                WriteSettings(Category, Field, DefaultValue)
+            End If
+            If Not DS.Tables(Category).Columns.Contains(Field) Then
+                WriteSettings(Category, Field, DefaultValue)
+            End If
 
-        If Not DS.Tables.Contains(Category) Then
-            WriteSettings(Category, Field, DefaultValue)
-        End If
-        If Not DS.Tables(Category).Columns.Contains(Field) Then
-            WriteSettings(Category, Field, DefaultValue)
-        End If
-
-        Return DS.Tables(Category).Rows(0)(Field)
-
+            Return DS.Tables(Category).Rows(0)(Field)
+        End SyncLock
     End Function
 
     Public Function DeleteSettings(Optional Category As String = "defaults",
                                  Optional Field As String = "default") As Boolean
-        If DS.Tables.Contains(Category) AndAlso DS.Tables(Category).Columns.Contains(Field) Then
-            DS.Tables(Category).Columns.Remove(Field)
-            mapWriteXml()
-        End If
-
+        SyncLock Blocco
+            If DS.Tables.Contains(Category) AndAlso DS.Tables(Category).Columns.Contains(Field) Then
+                DS.Tables(Category).Columns.Remove(Field)
+                mapWriteXml()
+            End If
+        End SyncLock
     End Function
 
     Public Function WriteSettings(Optional Category As String = "defaults",
                                    Optional Field As String = "default",
                                    Optional Value As String = "") As Boolean
-        If Not DS.Tables.Contains(Category) Then DS.Tables.Add(Category)
-        If Not DS.Tables(Category).Columns.Contains(Field) Then DS.Tables(Category).Columns.Add(Field, GetType(String))
-        ' A new table gets its single row here. Later writes only update row 0.
-        If DS.Tables(Category).Rows.Count = 0 Then
-            Dim dr As DataRow = DS.Tables(Category).NewRow
-            dr.BeginEdit()
-            dr(Field) = Value
-            dr.EndEdit()
-            DS.Tables(Category).Rows.Add(dr)
-        Else
-            DS.Tables(Category).Rows(0)(Field) = Value
-        End If
+        SyncLock Blocco
+            If Not DS.Tables.Contains(Category) Then DS.Tables.Add(Category)
+            If Not DS.Tables(Category).Columns.Contains(Field) Then DS.Tables(Category).Columns.Add(Field, GetType(String))
+            ' A new table gets its single row here. Later writes only update row 0.
+            If DS.Tables(Category).Rows.Count = 0 Then
+                Dim dr As DataRow = DS.Tables(Category).NewRow
+                dr.BeginEdit()
+                dr(Field) = Value
+                dr.EndEdit()
+                DS.Tables(Category).Rows.Add(dr)
+            Else
+                DS.Tables(Category).Rows(0)(Field) = Value
+            End If
 
-        ' Every write rewrites the whole file, with or without the schema depending on FlagSchema.
-        mapWriteXml()
+            ' Every write rewrites the whole file, with or without the schema depending on FlagSchema.
+            mapWriteXml()
+        End SyncLock
     End Function
 
     Public Sub New(Optional XmlFile As String = "")
@@ -89,16 +95,16 @@ Public Class clsIni
     End Function
 
     Public Sub ReloadSettings()
-
-        ' A missing file is first created from the current DataSet, so the ReadXml below has a
-        ' file to read on first run.
-        If Not File.Exists(mXmlFile) Then mapWriteXml()
-        DS.Clear()
-        If _FlagSchema Then
-            DS.ReadXml(mXmlFile, XmlReadMode.ReadSchema)
-        Else
-            DS.ReadXml(mXmlFile)
-        End If
-
+        SyncLock Blocco
+            ' A missing file is first created from the current DataSet, so the ReadXml below has a
+            ' file to read on first run.
+            If Not File.Exists(mXmlFile) Then mapWriteXml()
+            DS.Clear()
+            If _FlagSchema Then
+                DS.ReadXml(mXmlFile, XmlReadMode.ReadSchema)
+            Else
+                DS.ReadXml(mXmlFile)
+            End If
+        End SyncLock
     End Sub
 End Class

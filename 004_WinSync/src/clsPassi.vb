@@ -245,9 +245,8 @@ Public Class clsPassi
         End If
 
         Try
-            ' File.Copy does not overwrite, so an existing target makes the step fail with Motivo
-            ' set.
-            System.IO.File.Copy(sf, tf)
+            ' The copy of an earlier run is overwritten.
+            System.IO.File.Copy(sf, tf, True)
         Catch ex As Exception
             Motivo = "Errore scrivendo localmente la risorsa:" & ex.Message
             Return False
