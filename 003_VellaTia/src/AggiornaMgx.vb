@@ -17,6 +17,8 @@ Public Class AggiornaMgx
     Private Firma As Integer
     Private BelrinorPath As String
     Private WithEvents Rsync As clsRsyncTools
+    ' The thread of the form that starts the update (ApplicaAggMgx's).
+    Private Contesto As Threading.SynchronizationContext = If(Threading.SynchronizationContext.Current, New Threading.SynchronizationContext)
 
     Public Sub New(ByVal Firma As Integer, ByVal BelrinorPath As String)
         Me.Firma = Firma
@@ -65,7 +67,11 @@ Public Class AggiornaMgx
         RaiseEvent PassoEseguito(IIf(tipoMsg = clsRsyncTools.TipoInfo.Errore, TipoInfo.Errore, TipoInfo.Info), strOut)
     End Sub
 
+    ''' <summary>
+    ''' rsync's lines arrive on pool threads (ProcShell.ExecuteWithEvents): they reach the form on
+    ''' its own thread, as soon as it handles its messages again (PassoEseguito's DoEvents).
+    ''' </summary>
     Private Sub Rsync_RsyncOuputData(ByVal testo As String) Handles Rsync.RsyncOuputData
-        RaiseEvent RsyncOuputData(testo)
+        Contesto.Post(Sub(o) RaiseEvent RsyncOuputData(testo), Nothing)
     End Sub
 End Class
