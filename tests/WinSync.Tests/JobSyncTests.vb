@@ -25,6 +25,18 @@ Public Class JobSyncTests
         Assert.True(env.WaitSts(sts))
     End Sub
 
+    ' The on-line backup 105 forced twice: between the runs a copy is removed by hand from the
+    ' destination and a file is changed; returns once both runs reported 0.
+    Private Shared Sub DueGiri(env As TestEnv, rimossa As String, cambiato As String)
+        env.Saggio(4, "105")
+        Assert.True(env.WaitSts("102$105$0"))
+        File.Delete(rimossa)
+        File.WriteAllText(cambiato, "nuovo")
+        Threading.Thread.Sleep(1000)
+        env.Saggio(4, "105")
+        Assert.True(TestEnv.WaitFor(Function() Server(env).Split(vbLf).Count(Function(l) l.StartsWith("report=5;105;0;")) = 2))
+    End Sub
+
     Private Shared Function Pacchetto(env As TestEnv) As String()
         Dim ds As New DataSet
         ds.ReadXml(Path.Combine(env.Prg, "dati", "pack100"))
@@ -117,13 +129,7 @@ Public Class JobSyncTests
         Using env As New TestEnv()
             Dim d5 As String = TestEnv.WriteFiles(Path.Combine(env.Folder, "d5"), "f.txt", "sub/g.txt")
             Dim copia As String = Avvia(env, "bk", "path=105;" & d5 & ";5;5;1;0 0 1 1 *;0") & "/bk/u1" & d5
-            env.Saggio(4, "105")
-            Assert.True(env.WaitSts("102$105$0"))
-            File.Delete(copia & "/sub/g.txt")
-            File.WriteAllText(d5 & "/f.txt", "nuovo")
-            Threading.Thread.Sleep(1000)
-            env.Saggio(4, "105")
-            Assert.True(TestEnv.WaitFor(Function() Server(env).Split(vbLf).Count(Function(l) l.StartsWith("report=5;105;0;")) = 2))
+            DueGiri(env, copia & "/sub/g.txt", d5 & "/f.txt")
             Assert.Equal("nuovo", File.ReadAllText(copia & "/f.txt"))
             Assert.False(File.Exists(copia & "/sub/g.txt"))
         End Using
@@ -158,15 +164,9 @@ Public Class JobSyncTests
             Assert.True(File.Exists(locale & "/docs/a.txt"))
             Assert.False(Directory.Exists(locale & "/docs/tmp"))
             Assert.False(File.Exists(locale & "/root.txt"))
-            env.Saggio(4, "105")
-            Assert.True(env.WaitSts("102$105$0"))
+            DueGiri(env, copia & "/b/h.txt", d5 & "/b/g.txt")
             Assert.True(File.Exists(copia & "/a/f.txt"))
             Assert.False(File.Exists(copia & "/root.txt"))
-            File.Delete(copia & "/b/h.txt")
-            File.WriteAllText(d5 & "/b/g.txt", "nuovo")
-            Threading.Thread.Sleep(1000)
-            env.Saggio(4, "105")
-            Assert.True(TestEnv.WaitFor(Function() Server(env).Split(vbLf).Count(Function(l) l.StartsWith("report=5;105;0;")) = 2))
             Assert.Equal("nuovo", File.ReadAllText(copia & "/b/g.txt"))
             Assert.False(File.Exists(copia & "/b/h.txt"))
             Assert.DoesNotContain("(code 23)", Server(env))
