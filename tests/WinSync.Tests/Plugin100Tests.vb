@@ -70,12 +70,13 @@ Public Class Plugin100Tests
         ini.WriteSettings("plug100", "sorgente", sorgente)
     End Sub
 
-    ' Runs the plug-in as WinSync's menu does, pressing OK and then closing the form once it shows.
+    ' Runs the plug-in as WinSync's menu does, pressing OK and then closing the form once it shows
+    ' (PerformClick does nothing on a button that cannot be selected yet).
     Private Shared Function Applica() As Integer
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
                                Dim f As Form = Application.OpenForms.OfType(Of VellaTia.ApplicaAggMgx).FirstOrDefault
-                               If f Is Nothing Then Return
+                               If f Is Nothing OrElse Not f.Controls.Find("OKButton", True)(0).CanSelect Then Return
                                t.Stop()
                                CType(f.Controls.Find("OKButton", True)(0), Button).PerformClick()
                                f.Close()
