@@ -27,6 +27,9 @@ Public Class frmSync
             KillThreads(False)
         End If
         Saggio.WriteSTS(clsSaggio.sts.offline)
+        ' Under Mono the end would wait for the jobs' threads, and a tray icon still shown is removed by the finalizer, which can block.
+        Me.NotifyIcon1.Visible = False
+        End
     End Sub
 
     Private Sub KillThreads(SafeMode As Boolean)
@@ -112,7 +115,8 @@ Public Class frmSync
     Private Sub RestoreMe()
         Me.NotifyIcon1.Visible = False
         Me.WindowState = FormWindowState.Normal
-        ' Mono applies no WindowState to a tool window: Nascondi hides it, and this shows it again.
+        ' Mono maps no window from WindowState, and Show does nothing to a form still Visible: hide it first.
+        Me.Hide()
         Me.Show()
     End Sub
 
@@ -767,6 +771,7 @@ Public Class frmSync
                     If HttpCmd.ProcessCount > 0 Then
                         ComandoSaggio.Add("0")
                     Else
+                        Saggio.WriteOUT(ComandoSaggio.ToArray)
                         Me.Close()
                     End If
                 Case clsSaggio.cmd.startAppAgg
