@@ -18,10 +18,13 @@ Public Class JobSyncTests
         Return srv
     End Function
 
-    ' Saggio command 7 logs in again and reads the jobs afresh, so those due this minute run again.
+    ' Saggio command 7 logs in again and reads the jobs afresh, so those due this minute run again. While
+    ' a job runs (one may start by itself at the turn of a minute) it answers "0" and does nothing: sent again.
     Private Shared Sub Rilancia(env As TestEnv, sts As String)
-        File.Delete(Path.Combine(env.Prg, "WinSync.sts"))
-        env.Saggio(7)
+        Assert.True(TestEnv.WaitFor(Function()
+                                        File.Delete(Path.Combine(env.Prg, "WinSync.sts"))
+                                        Return Not env.Saggio(7).Contains("0")
+                                    End Function))
         Assert.True(env.WaitSts(sts))
     End Sub
 
