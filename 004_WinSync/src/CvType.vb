@@ -16,6 +16,8 @@ Public Class CvType
             ' gives 4.
             SafeInt = Convert.ToInt32(ToCnv)
         Catch eFmt As FormatException
+            _Valido = False
+            SafeInt = defaultValue
         Catch ex As Exception
             _Valido = False
             SafeInt = defaultValue
@@ -66,8 +68,7 @@ Public Class CvType
         Try
             SafeDate = CDate(ToCnv)
         Catch ex As Exception
-            ' Unconvertible input returns Nothing.
-            SafeDate = Nothing
+            SafeDate = defaultValue
         End Try
     End Function
     Public Shared Function IsDate(ByVal ToCnv As Object, Optional yearMin As Integer = 1990) As Boolean

@@ -128,13 +128,13 @@ Public Class InstKeys
             ' rendiamo scrivibili: 
             '-------------------------
             If IO.File.Exists(DestKeyFile) Then
-                ' Files left at 700 by an earlier install are opened up first so the overwriting
-                ' copy below can replace them.
-                myshell.Comando = "chmod 777 " & DestKeyFile
+                ' Files left by an earlier install are made writable by their owner only, so the
+                ' overwriting copy below can replace them and a failed copy leaves no key open.
+                myshell.Comando = "chmod 700 " & DestKeyFile
                 myshell.ExecuteGetString()
             End If
             If IO.File.Exists(fingertip) Then
-                myshell.Comando = "chmod 777 " & fingertip
+                myshell.Comando = "chmod 700 " & fingertip
                 myshell.ExecuteGetString()
             End If
 

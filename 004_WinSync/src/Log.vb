@@ -58,7 +58,7 @@ Public Class Log
 
     Public Shared Sub WriteHTMLdata(dataHtml As String)
         Try
-            IO.File.WriteAllText(IO.Path.Combine(LocalLog, String.Format("htmlresp{0:ddMMyymmss}.html", Date.Now)), dataHtml)
+            IO.File.WriteAllText(IO.Path.Combine(LocalLog, String.Format("htmlresp{0:ddMMyyHHmmss}.html", Date.Now)), dataHtml)
         Catch ex As Exception
             ' A failed HTML dump is recorded in the day's log file instead.
             Write(ex.Message, "[WriteHTMLdata]", TipoErrore.Erro)

@@ -249,8 +249,8 @@ Public Class ProcShell
 
             'We're in!
             inputStream.Write("cd " & _home & Environment.NewLine)
-            If Application.StartupPath.Substring(1, 1) = Path.VolumeSeparatorChar Then
-                inputStream.Write(Application.StartupPath.Substring(0, 2) & Environment.NewLine)
+            If _home.Substring(1, 1) = Path.VolumeSeparatorChar Then
+                inputStream.Write(_home.Substring(0, 2) & Environment.NewLine)
             End If
             If IsItRsync() Then
                 inputStream.Write("SETLOCAL" & Environment.NewLine)

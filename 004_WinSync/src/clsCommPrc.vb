@@ -375,7 +375,7 @@ Public Class clsCommPrc
             Dim rispostaServer As String = Http.HttpGet(cmd.ToString)
             Dim ris() As String = rispostaServer.Split(";")
             If (ris.Length > 0) And rispostaServer.StartsWith("001:") Then
-                _ClientBlock = CvType.SafeInt(ris(1), 0)
+                If ris.Length > 1 Then _ClientBlock = CvType.SafeInt(ris(1), 0)
 
                 Return True
             Else
@@ -428,7 +428,7 @@ Public Class clsCommPrc
                                     IDsync = 900 'sicuro
                                 End If
                             End If
-                            If Integer.TryParse(Val(5), _TipoAuth) = False Then
+                            If Val.Length < 6 OrElse Integer.TryParse(Val(5), _TipoAuth) = False Then
                                 _TipoAuth = 1
                             End If
 
@@ -446,7 +446,7 @@ Public Class clsCommPrc
                                     IDsync = 900 'sicuro
                                 End If
                             End If
-                            If Integer.TryParse(Val(5), _TipoAuth) = False Then
+                            If Val.Length < 6 OrElse Integer.TryParse(Val(5), _TipoAuth) = False Then
                                 _TipoAuth = 1
                             End If
                             Dim n1 As Integer = _UrlRsyncServer.Length
@@ -454,7 +454,7 @@ Public Class clsCommPrc
                             Dim n3 As Integer = _LocalRepository.Length
                         End If
                     ElseIf saggio.StartsWith("201:3") Then
-                        If Val.Length >= 1 Then
+                        If Val.Length >= 2 Then
                             _bSendRSyncOutput = IIf(Val(1) = "1", True, False)
                         End If
                     ElseIf saggio.StartsWith("201:4") Then
@@ -466,7 +466,7 @@ Public Class clsCommPrc
                                     IDsync = 900
                                 End If
                             End If
-                            If Integer.TryParse(Val(4), _TipoAuth) = False Then
+                            If Val.Length < 5 OrElse Integer.TryParse(Val(4), _TipoAuth) = False Then
                                 _TipoAuth = 1
                             End If
                         End If
@@ -479,7 +479,7 @@ Public Class clsCommPrc
                             End If
                             _OpzioniAggPrg = Val(3)
                             _OpzioniBackup = Val(4)
-                            If Integer.TryParse(Val(5), _PollingConfig) = False Then
+                            If Val.Length < 6 OrElse Integer.TryParse(Val(5), _PollingConfig) = False Then
                                 _PollingConfig = 10
                             End If
                             If _PollingConfig < 10 Then
@@ -627,14 +627,14 @@ Public Class clsCommPrc
             bkDir = "--backup --backup-dir=" & ApiciInPath(ExpandDriveCw(g.repo_bk_path, "c") & job.Modulo & "/" & job.RepoVers & "/")
         End If
         Return LocalRsyncCmd() & " " & CustomOptions & " " & _
-            IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString, "") & _
+            IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString & " ", "") & _
             Test2AddFilters(job) & _
             ConvWinPath2CgwPathInPar(_OpzioniAggPrg) & " " &
             OpzioniSicurezza() & bkDir & " " & targetSRC & " " & ApiciInPath(ExpandDriveCw(targetDST, "c"))
     End Function
     Public Function WriteStep4Plugin(ByVal dati As String, ByVal firma As Integer) As Boolean
         System.IO.File.AppendAllText(FileNameStep4Plugin(firma), dati & vbCrLf)
-
+        Return True
     End Function
     Public Function ResetStep4Plugin(ByVal firma As Integer) As Boolean
         Dim nf = FileNameStep4Plugin(firma)
@@ -648,16 +648,16 @@ Public Class clsCommPrc
     End Function
     Public Function BuildDestinazioneAggironamenti(job As JobSync, Optional CustomDst As String = "") As String
         Dim targetDST As String = JoinBarre(_LocalRepository.Trim, job.Modulo.Trim, "\")
-        If targetDST.Length <= 3 And targetDST.Substring(1, 1) = ":" Or targetDST.IndexOf("..") > 0 Then
+        If targetDST.Length <= 3 And Mid(targetDST, 2, 1) = ":" Or targetDST.IndexOf("..") > 0 Then
             Dim newTarget As String = System.IO.Path.Combine(System.IO.Path.Combine(Application.StartupPath, "repo"), job.Modulo)
             Dim yMsg = "ATTENZIONE: per motivi di sicurezza la destinazione programmata :" & targetDST & " verrà modificata in " & newTarget
             Log.Write(yMsg, "", Log.TipoErrore.Info)
             targetDST = newTarget
         End If
-        If targetDST = "\" Or targetDST = "/" Then
+        If targetDST = "\" Or targetDST = "/" Or targetDST = "" Then
             targetDST = "\rootpath\prg" & job.IDaggio.ToString
         End If
-        If Not (targetDST.StartsWith("\\") Or targetDST.Substring(1, 2) = ":\") Then
+        If Not (targetDST.StartsWith("\\") Or Mid(targetDST, 2, 2) = ":\") Then
             targetDST = System.IO.Path.Combine(Application.StartupPath, targetDST)
         End If
         If CustomDst.Length > 0 Then
@@ -767,13 +767,13 @@ Public Class clsCommPrc
         End If
         cmdBkParte1 = LocalRsyncCmd() & IIf(isRestoreLike4Param, " -avrz --delete --partial --chmod=ugo=rwX ",
              " -avrz --delete --partial --no-p --no-g --chmod=ugo=rwX ") &
-            IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString, "") &
+            IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString & " ", "") &
             ConvWinPath2CgwPathInPar(_OpzioniAggPrg) & " " &
             cmdExcludePart(pathInclude, listPathExclude) & cmd & IIf(isRestoreLike4Param, OpzioniSicurezza, "")
 
-        Return LocalRsyncCmd() & IIf(isRestoreLike4Param, " -avrz --delete --partial --chmod=u=rwX",
+        Return LocalRsyncCmd() & IIf(isRestoreLike4Param, " -avrz --delete --partial --chmod=u=rwX ",
              " -avrz --delete --partial --no-p --no-g ") &
-            IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString, "") &
+            IIf(_MaxBanda > 0, "--bwlimit=" & _MaxBanda.ToString & " ", "") &
             ConvWinPath2CgwPathInPar(_OpzioniAggPrg) & " " &
             cmdExcludePart(pathInclude, listPathExclude) & cmd & IIf(isRestoreLike4Param, OpzioniSicurezza, "") &
         IIf(isRestoreLike4Param, ApiciInPath(ExpandDriveCw(incrbkBack, "c")), ApiciInPath(ExpandDriveCw(pathInclude, "c"))) & " " & ApiciInPath(targetDST)
@@ -1049,7 +1049,7 @@ Public Class clsCommPrc
 #Region " internal function "
     Private Function IsLocalUrl(ByVal Url As String) As Boolean
         If Url.Length < 1 Then Return True
-        Return Url.StartsWith("\\") Or Url.Substring(1, 1) = ":"
+        Return Url.StartsWith("\\") Or Mid(Url, 2, 1) = ":"
     End Function
     Private Function BuildPathServerComune(Optional ByVal UrlServer As String = "") As String
         If UrlServer.Length = 0 Then
@@ -1162,7 +1162,7 @@ Public Class clsCommPrc
         If MyPath.ToLower.StartsWith(drv & ":\") Then
             Return MyPath.ToLower.Replace(drv & ":\", "/cygdrive/" & drv & "/").Replace("\", "/").Trim
         Else
-            Return MyPath.Trim.Replace("1\", "/")
+            Return MyPath.Trim.Replace("\", "/")
         End If
 
 

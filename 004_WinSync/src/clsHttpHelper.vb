@@ -30,6 +30,7 @@ Public Class clsHttpHelper
         _proxyPort = port
         _proxyUsr = usr
         _proxyPwd = pwd
+        Return True
     End Function
 
     ''' <summary>
@@ -42,6 +43,7 @@ Public Class clsHttpHelper
                CvType.SafeInt(g.OptSet.GetSettings("ProxySettings", "ProxyPort", ""), 0),
                g.OptSet.GetSettings("ProxySettings", "ProxyUser", ""),
                g.DecryptString(g.OptSet.GetSettings("ProxySettings", "ProxyPwd", "")))
+        Return True
     End Function
 
     ReadOnly Property LastErrorString() As String
@@ -124,9 +126,9 @@ Public Class clsHttpHelper
 
             Dim client As New WebClient()
             SetupProxy(client)
-            ' A "?" is added only when Parametri lacks one: "a=1" and "?a=1" both give url &
-            ' "?a=1".
-            Dim url As String = getHttpHandle & IIf(Parametri.StartsWith("?"), Parametri, "?" & Parametri)
+            ' Parametri may start with "?" or not: "a=1" and "?a=1" both give url & "?a=1", or
+            ' url & "&a=1" when the url already holds a query, as in debug mode.
+            Dim url As String = getHttpHandle & IIf(getHttpHandle.IndexOf("?") < 0, "?", "&") & Parametri.TrimStart("?"c)
             Return client.UploadString(url, "POST", PostData)
 
         Catch ex As Exception
@@ -145,9 +147,8 @@ Public Class clsHttpHelper
             Url = getHttpHandle & IIf(getHttpHandle.IndexOf("?") < 0, "?", "&") & UrlPart2
             If g.debug_level > 1 Then Log.TraceOut("-HTTPGET: " & Url, True)
             Dim bytes As Byte() = client.DownloadData(Url)
-            ' ASCII decoding turns every byte above 127 into "?". Replies must be plain ASCII to
-            ' arrive unchanged.
-            Dim result As String = System.Text.Encoding.ASCII.GetString(bytes)
+            ' Decoded as UTF-8, which reads plain ASCII replies unchanged and keeps accented text.
+            Dim result As String = System.Text.Encoding.UTF8.GetString(bytes)
             If g.debug_level > 1 Then Log.TraceOut("-ritorno: " & result, False)
             Return result
         Catch ex As Exception

@@ -54,8 +54,8 @@ Public Class clsPassi
         NextStep = CvType.SafeInt(term(7), 0)
         NumRiga = CvType.SafeInt(term(8), 0)
         IDriga = CvType.SafeInt(term(9), 0)
-        IDsuper = CvType.SafeString(term(10), "")
-        IDcliente = CvType.SafeString(term(11), "")
+        IDsuper = CvType.SafeInt(term(10), 0)
+        IDcliente = CvType.SafeInt(term(11), 0)
 
         Compiled = False
         ComandoOk = True
@@ -281,7 +281,7 @@ Public Class clsPassi
             ' se ho in un qualche modo un errore, il comando lo considero come da non eseguire.
             Dim msg = "Errore interno verificando l'esistenza di file/dir il passo viene saltato:" & ex.Message
             Log.Write(msg, "", Log.TipoErrore.Info)
-            Return False
+            Return True
         End Try
 
     End Function

@@ -67,9 +67,9 @@ Public Class clsSetupBackup
                 Dim b As New bkJob(riga)
                 If b.isValid Then
                     bkjobList.Add(b)
-                End If
-                If Not DownLoadListe(b) Then
-                    Return False
+                    If Not DownLoadListe(b) Then
+                        Return False
+                    End If
                 End If
             Next
             Return True
@@ -163,7 +163,7 @@ Public Class clsSetupBackup
     Private Sub WriteHTMLdata(ByVal dataHtml As String)
         Try
             IO.File.WriteAllText(IO.Path.Combine(g.LocalLog(), _
-                   String.Format("htmlresp{0:ddMMyymmss}.html", Date.Now)), dataHtml)
+                   String.Format("htmlresp{0:ddMMyyHHmmss}.html", Date.Now)), dataHtml)
         Catch ex As Exception
             MsgBox("Errore interno grave:" & ex.Message)
         End Try

@@ -76,8 +76,10 @@ Public Class clsZip4
             Dim arg2 = "-in " & Chr(34) & strZipFile & Chr(34) & " "
             Dim arg3 = "-out " & Chr(34) & strZipFile & ".enc" & Chr(34) & " "
             ' -a writes base64 and -nosalt makes the same password and input always give the same
-            ' output. The plain archive is deleted only when openssl succeeds.
-            Dim arg4 = "-k " & GlobalPassw & " -nosalt"
+            ' output. The password reaches openssl through the environment that cmd.exe inherits,
+            ' not the command line. The plain archive is deleted only when openssl succeeds.
+            Environment.SetEnvironmentVariable("WINSYNC_ZIPPASSW", GlobalPassw)
+            Dim arg4 = "-pass env:WINSYNC_ZIPPASSW -nosalt"
             Dim flg As Boolean = EsegueCmdExternal(arg1 & arg2 & arg3 & arg4)
             If flg Then File.Delete(strZipFile)
             Return flg

@@ -217,7 +217,7 @@ Partial Class frmSetup
         '
         Me.txtProxyPort.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.txtProxyPort.Location = New System.Drawing.Point(91, 33)
-        Me.txtProxyPort.MaxLength = 3
+        Me.txtProxyPort.MaxLength = 5
         Me.txtProxyPort.Name = "txtProxyPort"
         Me.txtProxyPort.Size = New System.Drawing.Size(48, 20)
         Me.txtProxyPort.TabIndex = 1

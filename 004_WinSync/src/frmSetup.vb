@@ -97,9 +97,9 @@ Public Class frmSetup
             ' prendi anche il file della chiave se non è già stato fatto
             '
             Http = New clsHttpHelper(txtUrl.Text)
-            Dim sret As String = Http.HttpGet("id=" & txtContratto.Text & "&pin=" & txtPin.Text & _
+            Dim sret As String = Http.HttpGet("id=" & Uri.EscapeDataString(txtContratto.Text) & "&pin=" & Uri.EscapeDataString(txtPin.Text) & _
                                              "&pc=0x000" & _
-                                             "&npc=" & txtNomePc.Text & _
+                                             "&npc=" & Uri.EscapeDataString(txtNomePc.Text) & _
                                              "&os=1" & _
                                              "&c=0")
             If sret.Length = 0 Then
@@ -180,7 +180,7 @@ Public Class frmSetup
             newDEBUG_LEVEL = CvType.SafeInt(g.OptSet.GetSettings("defaults", "debug_level", "0"), 0)
         End If
 
-        g.OptSet.WriteSettings("defaults", "rsync_path", "$p/rsync/rsync.exe")
+        g.OptSet.WriteSettings("defaults", "rsync_path", FormaContratta(lblPathRsync.Text))
         g.OptSet.WriteSettings("defaults", "http_handle", txtUrl.Text)
         g.OptSet.WriteSettings("defaults", "idcontratto", txtContratto.Text)
         g.OptSet.WriteSettings("defaults", "debug_level", newDEBUG_LEVEL.ToString)
@@ -254,15 +254,15 @@ Public Class frmSetup
         End Try
     End Sub
     ''' <summary>
-    ''' A missing value makes GetValue return Nothing, so ToString throws and the catch returns
-    ''' False. CreateSubKey creates the Run key if it is absent.
+    ''' A missing value reads as an empty string, so the result is False. CreateSubKey creates the
+    ''' Run key if it is absent.
     ''' </summary>
     Public Function TestAtStartup(ApplicationName As String) As Boolean
         Try
             Dim RegKey As RegistryKey
             RegKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run")
             RegKey.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
-            Dim value As String = RegKey.GetValue(ApplicationName).ToString
+            Dim value As String = CStr(RegKey.GetValue(ApplicationName, ""))
             RegKey.Close()
             Return value.Length > 0
         Catch ex As Exception

@@ -550,7 +550,7 @@ Public Class frmSync
             FrmIttPeople.Top = Me.Top
             FrmIttPeople.Left = Me.Left
         Catch ex As Exception
-
+            Log.Write(ex.Message, "StatoDelleAttivita", Log.TipoErrore.Erro)
         End Try
     End Sub
 

@@ -46,7 +46,7 @@ Public Class frmViewJob
             '--------------------------------
 
 
-            .SuspendLayout()
+            .BeginUpdate()
 
 
             For Each Job As JobSync In MyHttpCmd.Jobs

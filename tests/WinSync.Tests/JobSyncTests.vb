@@ -4,15 +4,16 @@ Public Class JobSyncTests
     ' W3-W5 through WinSync started in saggio mode against the stand-in server and a real rsync
     ' daemon (modules repo, bk, up). Updates run by their CronTab ("* * * * *"), backups are forced
     ' with saggio command 4, the upload with 11; the end of each run is JobThreadEnd's status line.
-    ' WinSync.config holds what frmSetup writes (and the saggio settings of TestEnv.WriteConfig).
+    ' WinSync.config holds what frmSetup writes (and the saggio settings of TestEnv.WriteConfig), and a
+    ' ZipPassword; the server sets a bandwidth limit and an rsync option for every job.
     Private Function Avvia(env As TestEnv, modulo As String, ParamArray righe() As String) As String
         Dim srv As String = Path.Combine(env.Folder, "srv")
         env.StartRsyncd("u1", "pw", "repo=" & srv & "/repo", modulo & "=" & srv & "/bk", "up=" & srv & "/up")
         Dim cfg() As String = {"contratto=u1", "pc=1;pc1", "config=201:1;127.0.0.1;bk;" & env.Folder & "/local;1;1",
             "config=201:2;127.0.0.1;repo;" & env.Folder & "/localrepo;1;1", "config=201:3;1",
-            "config=201:4;127.0.0.1;up;1;1", "config=202:0;3;;;;10;0;127.0.0.1"}
+            "config=201:4;127.0.0.1;up;1;1", "config=202:0;3;;--timeout=60;;10;10000;127.0.0.1"}
         env.StartServer(String.Join(vbLf, cfg.Concat(righe)) & vbLf)
-        env.WriteConfig("rsync_path", "$p/rsync/rsync.exe", "idcontratto", "u1", "debug_level", "0", "idpc", "1", "ssh_ok", "10")
+        env.WriteConfig("rsync_path", "$p/rsync/rsync.exe", "idcontratto", "u1", "debug_level", "0", "idpc", "1", "ssh_ok", "10", "ZipPassword", "due parole")
         env.StartWinSync()
         Assert.True(env.WaitSts("11"))
         Return srv
@@ -73,18 +74,19 @@ Public Class JobSyncTests
     End Sub
 
     ' The resources: downloaded (dw), or copied from the local special repository (fs), again at every run.
+    ' A one-letter module; a step without reseller and customer.
     <Fact>
     Public Sub UpdateRunsItsCustomStepsWithTheirResources()
         Using env As New TestEnv()
-            TestEnv.WriteFiles(Path.Combine(env.Folder, "srv", "repo", "modA"), "sub/b.txt", "sub/b2.txt")
+            TestEnv.WriteFiles(Path.Combine(env.Folder, "srv", "repo", "m"), "sub/b.txt", "sub/b2.txt")
             File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(env.Prg, "repo")).FullName, "escl"), "b.txt")
-            Avvia(env, "bk", "job=200:1;11;Agg;1.2;1.2;0;200;100;modA;* * * * *;0;0;0;;;;;0",
+            Avvia(env, "bk", "job=200:1;11;Agg;1.2;1.2;0;200;100;m;* * * * *;0;0;0;;;;;0",
                   "steps.11=203:0;1;1;-avzi --exclude-from={dw:excl} ;sub;dsub;0;0;1;5;0;0",
                   "steps.11=203:0;1;2;{testfile:manca} -avzi;;salta;0;0;2;6;0;0",
-                  "steps.11=203:0;1;3;-avzi --exclude-from={fs:escl} ;sub;fsub;0;0;3;7;0;0",
+                  "steps.11=203:0;1;3;-avzi --exclude-from={fs:escl} ;sub;fsub;0;0;3;7;;",
                   "resource.11.1.5.excl=b2.txt")
             Assert.True(env.WaitSts("202$11$1.2$0$0"))
-            Dim dst As String = Path.Combine(env.Folder, "localrepo", "modA")
+            Dim dst As String = Path.Combine(env.Folder, "localrepo", "m")
             Assert.True(File.Exists(Path.Combine(dst, "dsub", "b.txt")))
             Assert.False(File.Exists(Path.Combine(dst, "dsub", "b2.txt")))
             Assert.False(Directory.Exists(Path.Combine(dst, "salta")))
@@ -119,9 +121,10 @@ Public Class JobSyncTests
             env.Saggio(4, "103")
             Assert.True(env.WaitSts("102$103$0"))
             Assert.True(File.Exists(srv & "/bk/u1" & d2 & "/sub/g.txt"))
-            Assert.True(File.Exists(srv & "/bk/u1" & d3 & "/d3.7z"))
-            Assert.True(File.Exists(srv & "/bk/u1" & d3 & "/sub/sub.7z"))
-            Assert.Contains("f.txt", TestEnv.Run("7za", "l """ & srv & "/bk/u1" & d3 & "/d3.7z"""))
+            ' The archives encrypted with the ZipPassword, as openssl enc -d reads them back.
+            Assert.True(File.Exists(srv & "/bk/u1" & d3 & "/sub/sub.7z.enc"))
+            TestEnv.Run("openssl", "enc -d -a -aes128 -nosalt -pass ""pass:due parole"" -in """ & srv & "/bk/u1" & d3 & "/d3.7z.enc"" -out """ & env.Folder & "/d3.7z""")
+            Assert.Contains("f.txt", TestEnv.Run("7za", "l """ & env.Folder & "/d3.7z"""))
         End Using
     End Sub
 

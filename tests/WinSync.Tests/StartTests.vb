@@ -1,20 +1,22 @@
 Imports System.IO
 
 Public Class StartTests
-    ' W2, W16, W14: WinSync started from its own start (saggio mode) logs in, reads its configuration,
-    ' reaches its idle cycle and answers the controller; closing (command 10) releases the token.
+    ' W2, W16, W14: WinSync started from its own start (saggio mode) logs in, reads its configuration
+    ' (201/202 lines without their optional last fields too, accented text as sent), reaches its idle
+    ' cycle and answers the controller; closing (command 10) releases the token.
     <Fact>
     Public Sub StartsConnectsAnswersAndCloses()
         Using env As New TestEnv()
-            env.StartServer("contratto=u1" & vbLf & "pc=1;pc1" & vbLf & "config=202:0;3;;;;10;0;127.0.0.1" & vbLf)
+            env.StartServer(String.Join(vbLf, "contratto=u1", "pc=1;pc1", "config=201:1;127.0.0.1;bk;/bk/locale;1", "config=201:2;127.0.0.1;repo;/repo;1",
+                "config=201:3", "config=201:4;127.0.0.1;up;1", "config=202:0;3;;;", "job=200:1;11;Novità;1;1;0;200;0;m;0 0 1 1 *;0;0;0;;;;;0") & vbLf)
             env.WriteConfig("idcontratto", "u1", "idpc", "1", "ssh_ok", "10")
             env.StartWinSync()
             Assert.True(env.WaitSts("2"))
             Assert.True(env.WaitSts("11"))
             Dim token As String = env.Saggio(8)(1)
             Assert.Equal(32, token.Length)
-            Assert.Equal(Path.Combine(env.Prg, "logs"), env.Saggio(1)(1).Split("$"c)(5))
-            Assert.EndsWith("$0", env.Saggio(2)(0))
+            Assert.Equal({Path.Combine(env.Prg, "logs"), "/bk/locale"}, env.Saggio(1)(1).Split("$"c).Where(Function(v, i) i = 5 Or i = 9))
+            Assert.StartsWith("1$11$Novità$", env.Saggio(2)(1))
             env.Saggio(10)
             Assert.True(env.WaitSts("0"))
             Assert.StartsWith("998:", New Net.WebClient().DownloadString(env.Handle & "?c=1&t=" & token))
