@@ -65,7 +65,7 @@ Public Class CvType
         Try
             Return CDate(ToCnv)
         Catch ex As Exception
-            Return Nothing
+            Return defaultValue
         End Try
     End Function
 

@@ -116,11 +116,11 @@ Friend Module SyncModule
     End Sub
 
     ''' <summary>
-    ''' True only when the column exists and its value converts to String.
+    ''' True when the column exists, whatever its value, null included.
     ''' </summary>
     Private Function isItemPresent(ByVal rc As DataRow, ByVal itmName As String) As Boolean
         Try
-            Dim s As String = CStr(rc.Item(itmName))
+            Dim s As Object = rc.Item(itmName)
             Return True
         Catch ex As Exception
             Return False
@@ -183,7 +183,7 @@ Friend Module SyncModule
     End Function
 
     Function RemoveSpecialChars(ByVal strPath As String) As String
-        Dim strReservedChars As String = "[" + New String(IO.Path.GetInvalidFileNameChars()) + "]"
+        Dim strReservedChars As String = "[" + Text.RegularExpressions.Regex.Escape(New String(IO.Path.GetInvalidFileNameChars())) + "]"
         Dim r As Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex( _
                                             strReservedChars, System.Text.RegularExpressions.RegexOptions.Compiled _
                                             Or System.Text.RegularExpressions.RegexOptions.Singleline _
@@ -238,7 +238,7 @@ Friend Module SyncModule
     Function GetBelrinorDir() As String
         Try
             Dim regBelrinor As Microsoft.Win32.RegistryKey = _
-            Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Example Vendor\Belrinor", True)
+            Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Example Vendor\Belrinor", False)
             If regBelrinor Is Nothing Then Return ""
 
             Dim oPathName As String  'que es el path de instalacion

@@ -32,10 +32,11 @@ Public Class Plugin
     ''' Blocks on the modal form and returns the code it leaves in retCode.
     ''' </summary>
     Public Function Aggiorna() As Integer Implements PluginAPI.IPlugin.Aggiorna
-        Dim f As New VellaTia.ApplicaAggMgx
-        f.Firma = Firma
-        f.ShowDialog()
-        Return f.retCode
+        Using f As New VellaTia.ApplicaAggMgx
+            f.Firma = Firma
+            f.ShowDialog()
+            Return f.retCode
+        End Using
     End Function
 
 End Class
