@@ -93,7 +93,8 @@ Public Class Explorer
             If p.Length > InitDir.Length Then
                 p = p.Substring(InitDir.Length + 1)
             Else
-                p = "/"
+                ' The end slash added below makes it "/".
+                p = ""
             End If
         End If
         If UseSlash Then
@@ -119,10 +120,10 @@ Public Class Explorer
         If Nodi Is Nothing Then Nodi = TreeView.Nodes 'Inizializzazione
 
         For Each tvNodo As TreeNode In Nodi
-            If tvNodo.Checked Then strBuild.Append(tvNodo.FullPath)
+            If tvNodo.Text = NodoPROVVISORIO Then Continue For
+            ' A ";" follows every ticked node.
+            If tvNodo.Checked Then strBuild.Append(tvNodo.FullPath & ";")
             If tvNodo.Nodes.Count > 0 Then strBuild.Append(GetSelected2String(tvNodo.Nodes))
-            ' A ";" follows every visited node, ticked or not.
-            strBuild.Append(";")
         Next
 
         ToolStripStatusLabel.Text = ""
@@ -168,10 +169,10 @@ Public Class Explorer
                     If tavola.ContainsKey(nome_file) Then lvi.Checked = tavola.Item(nome_file)
                 End If
             Next
+            ToolStripStatusLabel.Text = ""
         Catch ex As Exception
             ToolStripStatusLabel.Text = ex.Message
         End Try
-        ToolStripStatusLabel.Text = ""
         LoadingListView = False
     End Sub
 
@@ -187,17 +188,21 @@ Public Class Explorer
         Dim dInfo As New IO.DirectoryInfo(e.Node.FullPath)
         ToolStripStatusLabel.Text = "Caricamento struttura..."
 
-        For Each Sub_dInfo As IO.DirectoryInfo In dInfo.GetDirectories
-            Dim tvChild As New TreeNode
-            tvChild.Text = Sub_dInfo.Name
-            tvChild.Name = Sub_dInfo.FullName.ToLower         'Solo per il search !
-            ' New children take the parent's check state.
-            tvChild.Checked = e.Node.Checked 'Deve essere Eredità del padre 
-            tvChild.Nodes.Add(NodoPROVVISORIO)
-            e.Node.Nodes.Add(tvChild)
-        Next
-
-        ToolStripStatusLabel.Text = ""
+        Try
+            For Each Sub_dInfo As IO.DirectoryInfo In dInfo.GetDirectories
+                Dim tvChild As New TreeNode
+                tvChild.Text = Sub_dInfo.Name
+                tvChild.Name = Sub_dInfo.FullName.ToLower         'Solo per il search !
+                ' New children take the parent's check state.
+                tvChild.Checked = e.Node.Checked 'Deve essere Eredità del padre 
+                tvChild.Nodes.Add(NodoPROVVISORIO)
+                e.Node.Nodes.Add(tvChild)
+            Next
+            ToolStripStatusLabel.Text = ""
+        Catch ex As Exception
+            ' A folder that cannot be read shows no subfolders, and the reason stays in the status bar.
+            ToolStripStatusLabel.Text = ex.Message
+        End Try
     End Sub
 
     Private Sub TreeView_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeView.NodeMouseClick
@@ -238,6 +243,11 @@ Public Class Explorer
         Dim tav As Hashtable
         If tvAttuale.Tag Is Nothing Then
             tav = New Hashtable
+            ' The new table starts from every listed file as shown, so a ticked folder keeps
+            ' reporting the files that stay ticked.
+            For Each lvi As ListViewItem In ListView.Items
+                tav(tvAttuale.FullPath & "\" & lvi.Text) = lvi.Checked
+            Next
         Else
             tav = tvAttuale.Tag
         End If

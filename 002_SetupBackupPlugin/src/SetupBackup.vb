@@ -230,8 +230,8 @@ Public Class SetupBackup
 
     Private Sub mCron_Done(stringaTempo As String) Handles mCron.Done
         CronString = stringaTempo
-        ' The dialog is closed and released here, so btnClock always creates a new frmCron seeded
-        ' with the current CronString.
+        ' The dialog is closed and let go here (btnClock disposes it), so btnClock always creates a
+        ' new frmCron seeded with the current CronString.
         mCron.Close()
         mCron = Nothing
         touchData()
@@ -296,8 +296,8 @@ Public Class SetupBackup
 
     Private Sub WriteHTMLdata(dataHtml As String)
         Try
-            ' The name holds day, month, two-digit year, minute and second but no hour.
-            Dim FileName As String = String.Format("htmlresp{0:ddMMyymmss}.html", Date.Now)
+            ' The name holds day, month, two-digit year, hour, minute and second.
+            Dim FileName As String = String.Format("htmlresp{0:ddMMyyHHmmss}.html", Date.Now)
             IO.File.WriteAllText(IO.Path.Combine(SetupHelpers.LocalLog(), FileName), dataHtml)
         Catch ex As Exception
             MsgBox("Errore interno grave:" & ex.Message)
@@ -380,6 +380,7 @@ Public Class SetupBackup
         With frmEx
             .InitDir = cmbPath.Text
             .ShowDialog()
+            .Dispose()
         End With
     End Sub
 
@@ -474,8 +475,10 @@ Public Class SetupBackup
     End Sub
 
     Private Sub btnClock_Click(sender As Object, e As EventArgs) Handles btnClock.Click
-        mCron = New frmCron With {.Tempo = Me.CronString}
-        mCron.ShowDialog()
+        Using f As New frmCron With {.Tempo = Me.CronString}
+            mCron = f
+            mCron.ShowDialog()
+        End Using
     End Sub
 
     Private Sub SetupIface()

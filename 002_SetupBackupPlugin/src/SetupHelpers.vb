@@ -142,7 +142,7 @@ Public Module SetupHelpers
     ' Remove invalid characters for a file or folder name
     '
     Function RemoveSpecialChars(ByVal strPath As String) As String
-        Dim regexInvalidChars As String = "[" & New String(Path.GetInvalidFileNameChars()) & "]"
+        Dim regexInvalidChars As String = "[" & Regex.Escape(New String(Path.GetInvalidFileNameChars())) & "]"
 
         Dim reg As Regex = New Regex(regexInvalidChars, RegexOptions.Compiled Or RegexOptions.Singleline Or RegexOptions.CultureInvariant)
 
@@ -206,7 +206,7 @@ Public Module SetupHelpers
 
     Public Function GetBelrinorDir() As String
         Try
-            Dim SubReg As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Weldenia srl\Belrinor", True)
+            Dim SubReg As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Weldenia srl\Belrinor", False)
             If SubReg Is Nothing Then
                 Return String.Empty
             End If

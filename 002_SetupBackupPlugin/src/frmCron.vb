@@ -373,7 +373,9 @@ Public Class frmCron
                 lb.SelectedItems.Clear()
                 chk.Checked = True
             Else
-                ' set
+                ' set: the values replace an earlier selection or "*"
+                lb.SelectedItems.Clear()
+                chk.Checked = False
                 ImpostaLB(lb, stmp(i), fmt)
             End If
         Next

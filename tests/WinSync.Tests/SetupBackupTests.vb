@@ -112,6 +112,8 @@ Public Class SetupBackupTests
         Directory.CreateDirectory(Path.Combine(r, "src"))
         File.WriteAllText(Path.Combine(r, "src", "a.txt"), "a")
         File.WriteAllText(Path.Combine(r, "src", "b.txt"), "b")
+        TestEnv.WriteFiles(Path.Combine(r, "lib"), "c.txt", "d.txt")
+        Directory.CreateDirectory(Path.Combine(r, "via"))
         Avvia("contratto=C1", "pc=7;test", "path=21;" & r & ";4;1;1;* * * * *;")
         Dim cron As String = "0,30" & vbTab & "2" & vbTab & "*" & vbTab & "*" & vbTab & "0,4"
         Apri(Sub(frm)
@@ -131,21 +133,30 @@ Public Class SetupBackupTests
                                         F(fc, "btnOK").PerformClick()
                                     End Sub)
                  F(frm, "btnClock").PerformClick()
-                 ' S4: a ticked folder and a file ticked in an unticked folder, relative to the root
+                 ' S4: a ticked folder, a file ticked in an unticked folder and the files left ticked in a
+                 ' ticked folder, relative to the root; a folder gone meanwhile opens empty, with the reason
                  Quando(Of Explorer)(Sub(x)
                                          Dim tv As TreeView = F(x, "TreeView")
                                          tv.Nodes(0).Expand()
                                          Dim nodo = Function(n As String) tv.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(t) t.Text = n)
+                                         Dim voce = Function(n As String) CType(F(x, "ListView"), ListView).Items.Cast(Of ListViewItem).First(Function(i) i.Text = n)
+                                         Dim clic = Sub(n As String) GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tv, {New TreeNodeMouseClickEventArgs(nodo(n), MouseButtons.Left, 1, 0, 0)})
                                          nodo("docs").Checked = True
-                                         GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tv, {New TreeNodeMouseClickEventArgs(nodo("src"), MouseButtons.Left, 1, 0, 0)})
-                                         CType(F(x, "ListView"), ListView).Items.Cast(Of ListViewItem).First(Function(i) i.Text = "a.txt").Checked = True
+                                         clic("src")
+                                         voce("a.txt").Checked = True
+                                         nodo("lib").Checked = True
+                                         clic("lib")
+                                         voce("d.txt").Checked = False
+                                         Directory.Delete(Path.Combine(r, "via"))
+                                         nodo("via").Expand()
+                                         Assert.NotEqual("", F(x, "ToolStripStatusLabel").Text)
                                          F(x, "ToolStripDropDownButton1").PerformClick()
                                      End Sub)
                  F(frm, "btnInc").PerformClick()
-                 Assert.Equal({"docs/", "src/a.txt"}, Righe(F(frm, "lvInc")))
+                 Assert.Equal({"docs/", "lib/c.txt", "src/a.txt"}, Righe(F(frm, "lvInc")))
                  F(frm, "AGGIORNAToolStripMenuItem").PerformClick()
                  Assert.Contains("path=21;" & r & ";4;1;1;" & cron & ";", Dati())
-                 Assert.Equal({"list.i.21=docs/", "list.i.21=src/a.txt"}, Dati().Where(Function(l) l.StartsWith("list.i.21=")).OrderBy(Function(l) l))
+                 Assert.Equal({"list.i.21=docs/", "list.i.21=lib/c.txt", "list.i.21=src/a.txt"}, Dati().Where(Function(l) l.StartsWith("list.i.21=")).OrderBy(Function(l) l))
              End Sub)
     End Sub
 
