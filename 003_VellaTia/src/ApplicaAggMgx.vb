@@ -120,8 +120,8 @@ Public NotInheritable Class ApplicaAggMgx
     End Function
 
     ''' <summary>
-    ''' True only when HKLM\SOFTWARE\Weldenia srl\Belrinor exists. SOFTWARE is opened for writing, so
-    ''' an access failure there is caught and reported as False.
+    ''' True only when HKLM\SOFTWARE\Weldenia srl\Belrinor exists. The keys are only read, and an
+    ''' access failure is caught and reported as False.
     ''' </summary>
     Private Function Test4ApoKeys() As Boolean
         Dim Res As Boolean
@@ -130,7 +130,7 @@ Public NotInheritable Class ApplicaAggMgx
             Dim reg2 As Microsoft.Win32.RegistryKey
             Dim reg3 As Microsoft.Win32.RegistryKey
 
-            reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
+            reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", False)
             If reg Is Nothing Then
                 Res = False
                 Exit Try
@@ -163,6 +163,7 @@ Public NotInheritable Class ApplicaAggMgx
         Dim setup As New PlugSetup
         With setup
             .ShowDialog()
+            .Dispose()
         End With
         setup = Nothing
     End Sub

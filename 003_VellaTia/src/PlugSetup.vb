@@ -56,7 +56,7 @@ Public Class PlugSetup
             .SelectedPath = BelrinorPath
             If .ShowDialog = Windows.Forms.DialogResult.OK Then
                 ' Controlla che sia nell'ambito di belrinor
-                If BelrinorPath.Length > 0 AndAlso Not .SelectedPath.ToLower.StartsWith(BelrinorPath.ToLower) Then
+                If BelrinorPath.Length > 0 AndAlso Not (.SelectedPath & IO.Path.DirectorySeparatorChar).ToLower.StartsWith(BelrinorPath.TrimEnd(IO.Path.DirectorySeparatorChar).ToLower & IO.Path.DirectorySeparatorChar) Then
                     ErrDataEntry.SetError(btnPex, "E' possibile escludere le sole sottocartelle di Belrinor!")
                     Exit Sub
                 End If
@@ -241,6 +241,8 @@ Public Class PlugSetup
         ErrDataEntry.SetError(btnMex, "")
         ErrDataEntry.SetError(chkBackup, "")
         ErrDataEntry.SetError(btnRepoSrc, "")
+        ErrDataEntry.SetError(btnDirRep, "")
+        ErrDataEntry.SetError(btnPathBelrinor, "")
     End Sub
 
     Private Sub btnRepoSrc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRepoSrc.Click

@@ -90,18 +90,20 @@ Public Class ProcShell
         Dim stdout As StreamReader = p.StandardOutput
         Dim stdErr As StreamReader = p.StandardError
         stdin.Write("cd " & _home & Environment.NewLine)
-        ' cd does not change the active drive in cmd, so the startup path's drive letter is sent
-        ' next, e.g. "D:" for "D:\App". This makes home current only when it lies on that drive.
-        If Application.StartupPath.Substring(1, 1) = Path.VolumeSeparatorChar Then
-            stdin.Write(Application.StartupPath.Substring(0, 2) & Environment.NewLine)
+        ' cd does not change the active drive in cmd, so home's drive letter is sent next, e.g.
+        ' "D:" for "D:\App\rsync". This makes home current.
+        If _home.Substring(1, 1) = Path.VolumeSeparatorChar Then
+            stdin.Write(_home.Substring(0, 2) & Environment.NewLine)
         End If
         stdin.Write(_Comando & Environment.NewLine)
         ' exit ends cmd, so the ReadToEnd calls below can return.
         stdin.Write("exit" & Environment.NewLine)
         _CapOut.Length = 0
         _CapErr.Length = 0
+        ' stderr is read meanwhile, so a command that fills it cannot block while stdout is read.
+        Dim errLetto = stdErr.ReadToEndAsync()
         _CapOut.Append(stdout.ReadToEnd())
-        _CapErr.Append(stdErr.ReadToEnd())
+        _CapErr.Append(errLetto.Result)
         If Not p.HasExited Then
             p.Kill() 'terminate the process.
         End If
@@ -143,8 +145,8 @@ Public Class ProcShell
             stdin.AutoFlush = True
 
             stdin.Write("cd " & _home & Environment.NewLine)
-            If Application.StartupPath.Substring(1, 1) = Path.VolumeSeparatorChar Then
-                stdin.Write(Application.StartupPath.Substring(0, 2) & Environment.NewLine)
+            If _home.Substring(1, 1) = Path.VolumeSeparatorChar Then
+                stdin.Write(_home.Substring(0, 2) & Environment.NewLine)
             End If
             stdin.Write(_Comando & Environment.NewLine)
             stdin.Write("exit" & Environment.NewLine)

@@ -31,6 +31,7 @@ Public Class clsIni
         If Not DS.Tables(Category).Columns.Contains(Field) Then Exit Function
         DS.Tables(Category).Columns.Remove(Field)
         mapWriteXml()
+        Return True
     End Function
 
     Public Function WriteSettings(Optional ByVal Category As String = "defaults", Optional ByVal Field As String = "default", Optional ByVal Value As String = "") As Boolean

@@ -44,14 +44,14 @@ Public Class clsRsyncTools
         sb_opzioni.Length = 0
     End Sub
     Public Sub add_exclude(ByVal ex As String)
-        'Add pattern to the exlude list for rsync
-        If sb_exclude.Length > 0 Then sb_exclude.Append(" ")
+        'Add pattern to the exlude list for rsync; one a line, as WriteExtFile splits them
+        If sb_exclude.Length > 0 Then sb_exclude.Append(ControlChars.Cr)
         sb_exclude.Append(ex)
     End Sub
 
     Public Sub add_include(ByVal ex As String)
-        'Add pattern to the include list for rsync
-        If sb_include.Length > 0 Then sb_include.Append(" ")
+        'Add pattern to the include list for rsync; one a line, as WriteExtFile splits them
+        If sb_include.Length > 0 Then sb_include.Append(ControlChars.Cr)
         sb_include.Append(ex)
     End Sub
     Public Sub add_options(ByVal ex As String)
@@ -114,8 +114,9 @@ Public Class clsRsyncTools
         End If
 
         ' Empty parts leave extra spaces. Example: "rsync.exe" with source "C:\Data" and
-        ' destination "E:\Bak" ends in "/cygdrive/c/data/ /cygdrive/e/bak/".
-        Return rsync_path & " " & sb_opzioni.ToString() & " " & exc & " " & inc & " " & ExpandDriveCw(sorgente, "c") & " " & ExpandDriveCw(destinazione, "c")
+        ' destination "E:\Bak" ends in "/cygdrive/c/data/" "/cygdrive/e/bak/", each in quotes so
+        ' that a folder name may hold spaces.
+        Return rsync_path & " " & sb_opzioni.ToString() & " " & exc & " " & inc & " " & Chr(34) & ExpandDriveCw(sorgente, "c") & Chr(34) & " " & Chr(34) & ExpandDriveCw(destinazione, "c") & Chr(34)
 
     End Function
     Public Function EsegueRsync() As Boolean

@@ -104,14 +104,17 @@ Public Class frmInst1
         ' Dividing by 1024000 gives the shown figure, e.g. 2048000 bytes displays as "2.00 Mb".
         strSpazioNecessario = String.Format("spazio necessario: {0:#,###.00} Mb", megaContati / 1024000)
         lblPbWork.Text = strSpazioNecessario
-        ' The stop flag is only checked here, between the measuring run and the copying run.
-        If btnStopPressed Then Exit Function
+        ' The stop flag is only checked here, between the measuring run and the copying run; the
+        ' next press of the button then resets the form.
+        If btnStopPressed Then workProgress = FlagProgress.EseguitoUnaVolta : Exit Function
         dnfo = New DriveInfo(txtRepLoc.Text)
         strSpazioDisponibile = String.Format("spazio disponibile : {0:#,###.00} Mb", dnfo.TotalFreeSpace / 1024000)
         ' megaContati holds the byte count from the "total size is" line, so it is compared
         ' directly with free bytes.
         If dnfo.TotalFreeSpace < megaContati Then
             lblPbWork.Text = strSpazioNecessario & " " & strSpazioDisponibile & " impossibile copiare!"
+            workProgress = FlagProgress.EseguitoUnaVolta
+            Return False
         Else
             lblPbWork.Text = strSpazioNecessario & " " & strSpazioDisponibile & " proseguo!"
         End If

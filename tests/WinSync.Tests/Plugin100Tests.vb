@@ -7,7 +7,7 @@ Public Class Plugin100Tests
     Implements IDisposable
 
     Private ReadOnly Env As New TestEnv()
-    Private ReadOnly Bel As String = Path.Combine(Env.Folder, "bel")
+    Private ReadOnly Bel As String = Path.Combine(Env.Folder, "bel rinor")
     Private ReadOnly Src As String = Path.Combine(Env.Folder, "src")
     Private ReadOnly Bak As String = Path.Combine(Env.Folder, "bak")
     Private ReadOnly Made As New List(Of String)
@@ -30,7 +30,8 @@ Public Class Plugin100Tests
         Next
         ds.Tables(0).Rows.Add("2.1", "7", "1")
         ds.WriteXml(TestEnv.HostPath("dati/pack100"), XmlWriteMode.WriteSchema)
-        ' A Belrinor folder with its local data, and an update that brings its own data folder.
+        ' A Belrinor folder (its name holds a space) with its local data, and an update that brings
+        ' its own data folder.
         Scrivi(Path.Combine(Bel, "inst", "config.srv"), "srv")
         Scrivi(Path.Combine(Bel, "app.exe"), "v1")
         Scrivi(Path.Combine(Bel, "dati", "archivio.db"), "locale")
