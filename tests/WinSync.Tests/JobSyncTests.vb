@@ -74,19 +74,19 @@ Public Class JobSyncTests
     End Sub
 
     ' The resources: downloaded (dw), or copied from the local special repository (fs), again at every run.
-    ' A one-letter module; a step without reseller and customer.
+    ' A step without reseller and customer.
     <Fact>
     Public Sub UpdateRunsItsCustomStepsWithTheirResources()
         Using env As New TestEnv()
-            TestEnv.WriteFiles(Path.Combine(env.Folder, "srv", "repo", "m"), "sub/b.txt", "sub/b2.txt")
+            TestEnv.WriteFiles(Path.Combine(env.Folder, "srv", "repo", "modA"), "sub/b.txt", "sub/b2.txt")
             File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(env.Prg, "repo")).FullName, "escl"), "b.txt")
-            Avvia(env, "bk", "job=200:1;11;Agg;1.2;1.2;0;200;100;m;* * * * *;0;0;0;;;;;0",
+            Avvia(env, "bk", "job=200:1;11;Agg;1.2;1.2;0;200;100;modA;* * * * *;0;0;0;;;;;0",
                   "steps.11=203:0;1;1;-avzi --exclude-from={dw:excl} ;sub;dsub;0;0;1;5;0;0",
                   "steps.11=203:0;1;2;{testfile:manca} -avzi;;salta;0;0;2;6;0;0",
                   "steps.11=203:0;1;3;-avzi --exclude-from={fs:escl} ;sub;fsub;0;0;3;7;;",
                   "resource.11.1.5.excl=b2.txt")
             Assert.True(env.WaitSts("202$11$1.2$0$0"))
-            Dim dst As String = Path.Combine(env.Folder, "localrepo", "m")
+            Dim dst As String = Path.Combine(env.Folder, "localrepo", "modA")
             Assert.True(File.Exists(Path.Combine(dst, "dsub", "b.txt")))
             Assert.False(File.Exists(Path.Combine(dst, "dsub", "b2.txt")))
             Assert.False(Directory.Exists(Path.Combine(dst, "salta")))
