@@ -172,7 +172,9 @@ Public Class frmRestore
         'Fine dell'esecuzione
         Select Case jobRunning
             Case JobKind.DownloadLista
-                LoadItems()
+                ' A failed listing leaves the tree not downloaded, so the next selection of the
+                ' root asks for it again.
+                If e.Result Then LoadItems()
                 EndLongJob()
             Case JobKind.Simulazione
                 EndLongJob()
