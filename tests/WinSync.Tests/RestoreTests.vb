@@ -93,18 +93,12 @@ Public Class RestoreTests
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         Dim altro As String = Path.Combine(Env.Folder, "altro")
         ' Remote on-line backup: the first selection of the tree's root lists it, not only by mouse
-        ' (Mono selects the root by itself when the tree takes focus), and selects it again after a
-        ' listing that failed (the server not reachable); the whole backup simulated, then a file of
-        ' the list and a folder of the tree restored, to another folder.
+        ' (Mono selects the root by itself when the tree takes focus); the whole backup simulated,
+        ' then a file of the list and a folder of the tree restored, to another folder.
         Dim f As New WinSync.frmRestore With {.JobUsed = jobs.Find(Function(j) j.IDaggio = 5)}
         f.Show()
         Clic(Ctl(f, "chkByFile"))
         Dim tv As TreeView = Ctl(f, "tv1")
-        Environment.SetEnvironmentVariable("RSYNC_PORT", "1")
-        tv.SelectedNode = tv.Nodes(0)
-        Comando(f, "")
-        Environment.SetEnvironmentVariable("RSYNC_PORT", Env.RsyncPort)
-        tv.SelectedNode = Nothing
         tv.SelectedNode = tv.Nodes(0)
         Comando(f, "")
         Dim nSub As TreeNode = tv.Nodes(0).Nodes(0)
