@@ -15,9 +15,6 @@ Public Class CvType
             ' Nothing converts to 0, and fractions round to even; for example, 2.5 gives 2 and 3.5
             ' gives 4.
             SafeInt = Convert.ToInt32(ToCnv)
-        Catch eFmt As FormatException
-            _Valido = False
-            SafeInt = defaultValue
         Catch ex As Exception
             _Valido = False
             SafeInt = defaultValue
