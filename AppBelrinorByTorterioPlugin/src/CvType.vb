@@ -11,7 +11,7 @@ Public Class CvType
     Public Shared Function SafeInt(ByVal ToCnv As Object, Optional ByVal defaultValue As Integer = 0) As Integer
         _Valido = True
         Try
-            Return CInt(Convert.ToInt32(ToCnv))
+            Return Convert.ToInt32(ToCnv)
         Catch ex As Exception
             _Valido = False
             Return defaultValue
@@ -21,7 +21,7 @@ Public Class CvType
     Public Shared Function SafeShort(ByVal ToCnv As Object, Optional ByVal defaultValue As Short = 0) As Short
         _Valido = True
         Try
-            Return CShort(Convert.ToInt16(ToCnv))
+            Return Convert.ToInt16(ToCnv)
         Catch ex As Exception
             _Valido = False
             Return defaultValue
@@ -31,7 +31,7 @@ Public Class CvType
     Public Shared Function SafeDouble(ByVal ToCnv As Object, Optional ByVal defaultValue As Double = 0) As Double
         _Valido = True
         Try
-            Return CDbl(Convert.ToDouble(ToCnv))
+            Return Convert.ToDouble(ToCnv)
         Catch ex As Exception
             _Valido = False
             Return defaultValue
@@ -41,7 +41,7 @@ Public Class CvType
     Public Shared Function SafeBool(ByVal ToCnv As Object, Optional ByVal defaultValue As Boolean = False) As Boolean
         _Valido = True
         Try
-            Return CBool(Convert.ToBoolean(ToCnv))
+            Return Convert.ToBoolean(ToCnv)
         Catch ex As Exception
             _Valido = False
             Return defaultValue
