@@ -283,8 +283,7 @@ Friend Module SyncModule
     Function EnryptString(ByVal strEncrypted As String) As String
         Try
             Dim b As Byte() = System.Text.Encoding.ASCII.GetBytes(strEncrypted)
-            Dim encrypted As String = Convert.ToBase64String(b)
-            Return encrypted
+            Return Convert.ToBase64String(b)
         Catch
             Return strEncrypted
         End Try
@@ -298,8 +297,7 @@ Friend Module SyncModule
     Function DecryptString(ByVal encrString As String) As String
         Try
             Dim b As Byte() = Convert.FromBase64String(encrString)
-            Dim decrypted As String = System.Text.Encoding.ASCII.GetString(b)
-            Return decrypted
+            Return System.Text.Encoding.ASCII.GetString(b)
         Catch
             Return encrString
         End Try
