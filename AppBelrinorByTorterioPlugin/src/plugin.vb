@@ -6,11 +6,11 @@ Public Class Plugin
 
 
     ''' <summary>
-    ''' Matches SyncModule.Firma (100), the number used in package file and table names.
+    ''' SyncModule.Firma (100), the number used in package file and table names.
     ''' </summary>
     Public ReadOnly Property Firma() As Integer Implements PluginAPI.IPlugin.Firma
         Get
-            Return 100
+            Return SyncModule.Firma
         End Get
     End Property
 
