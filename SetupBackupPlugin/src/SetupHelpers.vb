@@ -30,10 +30,10 @@ Public Module SetupHelpers
 
 #Region "Got req. from belrinor repo"
     ''' <summary>
-    ''' Legge un info del pakage belrinor
+    ''' Legge un info del package belrinor
     ''' </summary>
     Public Function GetPackageKey(TagKey As String) As String
-        Dim FileName As String = PakageInfoFile()
+        Dim FileName As String = PackageInfoFile()
         Dim Ds As New DataSet
         If Not File.Exists(FileName) Then
             Return String.Empty
@@ -47,10 +47,10 @@ Public Module SetupHelpers
     End Function
 
     ''' <summary>
-    ''' Legge le righe del pakage belrinor
+    ''' Legge le righe del package belrinor
     ''' </summary>
     Public Function GetPackageDrs() As DataRowCollection
-        Dim FileName As String = PakageInfoFile()
+        Dim FileName As String = PackageInfoFile()
         Dim Ds As New DataSet
         If Not File.Exists(FileName) Then
             Return Nothing
@@ -64,14 +64,14 @@ Public Module SetupHelpers
     End Function
 
     ''' <summary>
-    ''' Restituisce il percorso del file info del pakage belrinor
+    ''' Restituisce il percorso del file info del package belrinor
     ''' </summary>
-    Public Function PakageInfoFile() As String
+    Public Function PackageInfoFile() As String
         Return Path.Combine(LocalCache(), "pack" & Firma.ToString)
     End Function
 
     ''' <summary>
-    ''' Scrive un info del pakage belrinor
+    ''' Scrive un info del package belrinor
     ''' </summary>
     Public Sub WritePackageKey(TagKey As String, Value As String)
         Dim Fname As String = Path.Combine(LocalCache(), "pack" & Firma.ToString)
