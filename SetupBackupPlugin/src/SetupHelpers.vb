@@ -232,7 +232,7 @@ Public Module SetupHelpers
     ''' <summary>
     ''' Codifica una stringa
     ''' </summary>
-    Public Function EnryptString(strEncrypted As String) As String
+    Public Function EncryptString(strEncrypted As String) As String
         Try
             Return Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(strEncrypted))
         Catch
@@ -241,7 +241,7 @@ Public Module SetupHelpers
     End Function
 
     ''' <summary>
-    ''' Decodifica una stringa codificata con la funzione Enrypt (Encrypt non esiste)
+    ''' Decodifica una stringa codificata con la funzione EncryptString
     ''' </summary>
     Public Function DecryptString(encrString As String) As String
         Try
