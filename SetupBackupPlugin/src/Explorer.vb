@@ -10,7 +10,7 @@ Public Class Explorer
     Public DoNotReportRoot As Boolean = True
     Public UseSlash As Boolean = True
     Public RootSelectedStopScan As Boolean = True
-    Public AppendSlahAtDirectoryEnd As Boolean = True 'Appende la "/" o la "\" a fine carico verso il mondo esterno delle directory (giusto per avere impostato la scan). Non influente al funzionamento interno
+    Public AppendSlashAtDirectoryEnd As Boolean = True 'Appende la "/" o la "\" a fine carico verso il mondo esterno delle directory (giusto per avere impostato la scan). Non influente al funzionamento interno
 
     Private tvAttuale As TreeNode
     Private LoadingListView As Boolean
@@ -83,7 +83,7 @@ Public Class Explorer
         'e sostituendo il tipo di backslash utilizzata nella nomenclatura (solo se trovate sole backslash o sole slash)
         Dim Result As String
         Dim aggiuntaFineDirectory As String = ""
-        If AppendSlahAtDirectoryEnd And Not isFile Then
+        If AppendSlashAtDirectoryEnd And Not isFile Then
             If UseSlash Then aggiuntaFineDirectory = "/" Else aggiuntaFineDirectory = "\"
         End If
         ' Prefix test ignores case. With InitDir "c:\windows", "c:\windows\system32\drivers"
