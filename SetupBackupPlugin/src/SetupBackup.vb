@@ -375,7 +375,6 @@ Public Class SetupBackup
         If cmbPath.Text.Length = 0 Then Beep() : Exit Sub
         ' DaChiDaLa picks the target list: 0 for inclusions, 1 for exclusions. The Explorer events
         ' use the same rule.
-        Dim lv As ListView = IIf(DaChiDaLa = 0, lvInc, lvExc)
         frmEx = New Explorer()
         With frmEx
             .InitDir = cmbPath.Text
