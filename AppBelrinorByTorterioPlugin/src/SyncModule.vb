@@ -34,7 +34,7 @@ Friend Module SyncModule
     ''' table or column is missing or unreadable.
     ''' </summary>
     Function GetPackageKey(ByVal TagKey As String, Optional ByVal tagFile As String = "pack") As String
-        Dim sPackagePath As String = SyncModule.PakageInfoFile(tagFile)
+        Dim sPackagePath As String = SyncModule.PackageInfoFile(tagFile)
         Dim Ds As New DataSet
         If Not IO.File.Exists(sPackagePath) Then Return ""
 
@@ -51,7 +51,7 @@ Friend Module SyncModule
     ''' table cannot be read.
     ''' </summary>
     Function GetPackageDrs(Optional ByVal tagFile As String = "pack") As DataRowCollection
-        Dim sPackagePath As String = SyncModule.PakageInfoFile(tagFile)
+        Dim sPackagePath As String = SyncModule.PackageInfoFile(tagFile)
         Dim Ds As New DataSet
         If Not IO.File.Exists(sPackagePath) Then Return Nothing
 
@@ -67,7 +67,7 @@ Friend Module SyncModule
     ''' <summary>
     ''' The file has no extension, so tag "pack" gives dati\pack100 under the startup folder.
     ''' </summary>
-    Function PakageInfoFile(Optional ByVal tag As String = "pack") As String
+    Function PackageInfoFile(Optional ByVal tag As String = "pack") As String
         Return System.IO.Path.Combine(SyncModule.LocalCache, tag & Firma.ToString)
     End Function
 
@@ -78,7 +78,7 @@ Friend Module SyncModule
     ''' </summary>
     Sub WritePackageKey(ByVal TagKey As String, ByVal Value As String, Optional ByVal tagFile As String = "pack")
 
-        Dim sPackagePath As String = SyncModule.PakageInfoFile(tagFile)
+        Dim sPackagePath As String = SyncModule.PackageInfoFile(tagFile)
         Dim drx As DataRow
 
 
@@ -280,7 +280,7 @@ Friend Module SyncModule
     ''' Base64 of the ASCII bytes, so "abc" gives "YWJj". Characters outside ASCII become "?" and do
     ''' not survive a round trip.
     ''' </summary>
-    Function EnryptString(ByVal strEncrypted As String) As String
+    Function EncryptString(ByVal strEncrypted As String) As String
         Try
             Dim b As Byte() = System.Text.Encoding.ASCII.GetBytes(strEncrypted)
             Return Convert.ToBase64String(b)
