@@ -11,7 +11,7 @@ Public Class AggiornaMgx
     End Enum
 
     Public Event PassoEseguito(ByVal Tipo As TipoInfo, ByVal Descrizione As String)
-    Public Event RsyncOuputData(ByVal Msg As String)
+    Public Event RsyncOutputData(ByVal Msg As String)
     Public Event EndAggiornamento(ByVal ExitCode As Integer)
 
     Private Firma As Integer
@@ -71,7 +71,7 @@ Public Class AggiornaMgx
     ''' rsync's lines arrive on pool threads (ProcShell.ExecuteWithEvents): they reach the form on
     ''' its own thread, as soon as it handles its messages again (PassoEseguito's DoEvents).
     ''' </summary>
-    Private Sub Rsync_RsyncOuputData(ByVal testo As String) Handles Rsync.RsyncOuputData
-        Contesto.Post(Sub(o) RaiseEvent RsyncOuputData(testo), Nothing)
+    Private Sub Rsync_RsyncOutputData(ByVal testo As String) Handles Rsync.RsyncOutputData
+        Contesto.Post(Sub(o) RaiseEvent RsyncOutputData(testo), Nothing)
     End Sub
 End Class

@@ -202,7 +202,7 @@ Public NotInheritable Class ApplicaAggMgx
         End Try
     End Sub
 
-    Private Sub Agg_RsyncOuputData(ByVal Msg As String) Handles Agg.RsyncOuputData
+    Private Sub Agg_RsyncOutputData(ByVal Msg As String) Handles Agg.RsyncOutputData
         ' The total file count is unknown, so the bar only cycles. With the default maximum of
         ' 100, it wraps to 0 after every 100 output lines.
         pb1.Value += 1

@@ -22,7 +22,7 @@ Public Class clsRsyncTools
     End Enum
 
     Public Event DebugMessages(ByVal tipoMsg As TipoInfo, ByVal strOut As String)
-    Public Event RsyncOuputData(ByVal testo As String)
+    Public Event RsyncOutputData(ByVal testo As String)
 
     Public comando_rsync, rsync_path, sorgente, destinazione As String
     ''' <summary>Exit code of the last run's shell.</summary>
@@ -155,7 +155,7 @@ Public Class clsRsyncTools
     End Function
 
     Private Sub RiceveRighe(ByVal strLinea As String)
-        RaiseEvent RsyncOuputData(strLinea)
+        RaiseEvent RsyncOutputData(strLinea)
     End Sub
 
     ''' <summary>

@@ -242,7 +242,7 @@ Public Class frmInst1
         GenLog(strOut)
     End Sub
 
-    Private Sub Rsync_RsyncOuputData(ByVal testo As String) Handles Rsync.RsyncOuputData
+    Private Sub Rsync_RsyncOutputData(ByVal testo As String) Handles Rsync.RsyncOutputData
         Dim pos As Integer
         If testo.StartsWith("total size is ") Then
             pos = testo.IndexOf("  speedup is ")
