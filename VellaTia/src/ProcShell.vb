@@ -20,7 +20,7 @@ Public Class ProcShell
         End Get
     End Property
 
-    ReadOnly Property RetournCode As Integer
+    ReadOnly Property ReturnCode As Integer
         Get
             Return retCode
         End Get
@@ -162,7 +162,7 @@ Public Class ProcShell
 
             Return retCode
         Catch ex As Exception
-            ' On an exception the function returns 0 and RetournCode keeps its previous value; the
+            ' On an exception the function returns 0 and ReturnCode keeps its previous value; the
             ' message is left in stdErrorResult.
             _CapErr.AppendLine(ex.Message)
         End Try
