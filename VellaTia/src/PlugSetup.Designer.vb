@@ -27,7 +27,7 @@ Partial Class PlugSetup
         Me.txtDirRep = New System.Windows.Forms.TextBox
         Me.Label1 = New System.Windows.Forms.Label
         Me.DirBrw = New System.Windows.Forms.FolderBrowserDialog
-        Me.lstExlude = New System.Windows.Forms.ListBox
+        Me.lstExclude = New System.Windows.Forms.ListBox
         Me.Label2 = New System.Windows.Forms.Label
         Me.btnDirRep = New System.Windows.Forms.Button
         Me.btnPex = New System.Windows.Forms.Button
@@ -75,15 +75,15 @@ Partial Class PlugSetup
         Me.Label1.TabIndex = 2
         Me.Label1.Text = "Cartella per backup versioni"
         '
-        'lstExlude
+        'lstExclude
         '
-        Me.lstExlude.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.lstExlude.FormattingEnabled = True
-        Me.lstExlude.Location = New System.Drawing.Point(18, 186)
-        Me.lstExlude.Name = "lstExlude"
-        Me.lstExlude.Size = New System.Drawing.Size(413, 119)
-        Me.lstExlude.TabIndex = 3
-        Me.ToolTip1.SetToolTip(Me.lstExlude, "Inserire le cartelle da escludere, come ad esempio quella delle copie interne o d" & _
+        Me.lstExclude.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.lstExclude.FormattingEnabled = True
+        Me.lstExclude.Location = New System.Drawing.Point(18, 186)
+        Me.lstExclude.Name = "lstExclude"
+        Me.lstExclude.Size = New System.Drawing.Size(413, 119)
+        Me.lstExclude.TabIndex = 3
+        Me.ToolTip1.SetToolTip(Me.lstExclude, "Inserire le cartelle da escludere, come ad esempio quella delle copie interne o d" & _
                 "egli archivi di esercizio")
         '
         'Label2
@@ -212,7 +212,7 @@ Partial Class PlugSetup
         Me.Controls.Add(Me.btnPex)
         Me.Controls.Add(Me.btnDirRep)
         Me.Controls.Add(Me.Label2)
-        Me.Controls.Add(Me.lstExlude)
+        Me.Controls.Add(Me.lstExclude)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.txtDirRep)
         Me.Controls.Add(Me.chkBackup)
@@ -231,7 +231,7 @@ Partial Class PlugSetup
     Friend WithEvents txtDirRep As System.Windows.Forms.TextBox
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents DirBrw As System.Windows.Forms.FolderBrowserDialog
-    Friend WithEvents lstExlude As System.Windows.Forms.ListBox
+    Friend WithEvents lstExclude As System.Windows.Forms.ListBox
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents btnDirRep As System.Windows.Forms.Button
     Friend WithEvents btnPex As System.Windows.Forms.Button

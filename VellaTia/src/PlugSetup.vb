@@ -29,11 +29,11 @@ Public Class PlugSetup
 
     Private Sub LoadIntoList(ByVal data As String)
         ' Carica la string passata dallo split in lista
-        lstExlude.Items.Clear()
+        lstExclude.Items.Clear()
         ' Skips the empty piece left by the trailing ";" that GetExcludes writes. For example,
         ' "a/;b/;" loads two items.
         For Each item As String In data.Split(New Char() {";"c})
-            If item.Length > 0 Then lstExlude.Items.Add(item)
+            If item.Length > 0 Then lstExclude.Items.Add(item)
         Next
     End Sub
 
@@ -61,7 +61,7 @@ Public Class PlugSetup
                     Exit Sub
                 End If
                 Dim dirmagix As String = BelrinorRsync(.SelectedPath)
-                If dirmagix.Length > 0 Then lstExlude.Items.Add(dirmagix)
+                If dirmagix.Length > 0 Then lstExclude.Items.Add(dirmagix)
             End If
         End With
     End Sub
@@ -101,9 +101,9 @@ Public Class PlugSetup
 
     Private Sub btnMex_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMex.Click
         ClearErrors()
-        If lstExlude.SelectedItems.Count > 0 Then
+        If lstExclude.SelectedItems.Count > 0 Then
             ' Only the first selected item is removed.
-            lstExlude.Items.Remove(lstExlude.SelectedItems(0))
+            lstExclude.Items.Remove(lstExclude.SelectedItems(0))
         Else
             ErrDataEntry.SetError(btnMex, "Prima selezionare un elemento da cancellare.")
         End If
@@ -113,7 +113,7 @@ Public Class PlugSetup
         btnPathBelrinor.Visible = Not Modo
         btnMex.Enabled = Modo
         btnPex.Enabled = Modo
-        lstExlude.Enabled = Modo
+        lstExclude.Enabled = Modo
     End Sub
 
     Private Sub btnPathBelrinor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPathBelrinor.Click
@@ -213,7 +213,7 @@ Public Class PlugSetup
     Private Function GetExcludes() As String
         ' Restituisce una stringa di esclusioni
         Dim sb As New StringBuilder
-        For Each item As Object In lstExlude.Items
+        For Each item As Object In lstExclude.Items
             If CvType.SafeString(item, "").Length > 0 Then
                 sb.Append(CvType.SafeString(item, ""))
                 sb.Append(";")
@@ -228,7 +228,7 @@ Public Class PlugSetup
     ''' </summary>
     Private Function InEsclusione(ByVal dirtest As String) As Boolean
         ' Verifica se la directory passata è inserita nelle esatte esclusioni
-        For Each item As Object In lstExlude.Items
+        For Each item As Object In lstExclude.Items
             If CvType.SafeString(item, "").Length > 0 AndAlso _
                             CvType.SafeString(item, "").ToLower = dirtest.ToLower Then Return True
         Next
