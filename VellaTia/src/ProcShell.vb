@@ -73,7 +73,6 @@ Public Class ProcShell
     End Sub
     Public Function ExecuteGetString() As String
         Dim p As New Process()
-        Dim szSyst = Environment.GetFolderPath(Environment.SpecialFolder.System)
 
         ' 6 start process
         p.StartInfo.FileName = "cmd.exe"
@@ -119,7 +118,6 @@ Public Class ProcShell
             Dim p As New Process()
 
 
-            Dim szSyst = Environment.GetFolderPath(Environment.SpecialFolder.System)
             ' 6 start process
             p.StartInfo.FileName = "cmd.exe"
             p.StartInfo.UseShellExecute = False

@@ -30,9 +30,8 @@ Public Class frmInst1
 
 #Region " Gestione form "
     Private Sub frmInst1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        Dim retMsg As String
         'Genera la riga di log della chiusura del plugin
-        retMsg = HttpDataLink("&c=9")
+        HttpDataLink("&c=9")
         _OnLine = False
         'Non intercetto eventuali errori in chiusura tanto se ne esce.
     End Sub
