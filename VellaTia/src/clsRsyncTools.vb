@@ -177,7 +177,7 @@ Public Class clsRsyncTools
 
     Private Function BuildExtFileName(prefix As String) As String
         ' Crea un nome di file con estensione .txt
-        Return IO.Path.Combine(g.LocalRsyncRepo, prefix & 100.ToString & ".txt")
+        Return IO.Path.Combine(g.LocalRsyncRepo, prefix & g.Firma.ToString & ".txt")
     End Function
 
     ''' <summary>

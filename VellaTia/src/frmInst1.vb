@@ -139,7 +139,7 @@ Public Class frmInst1
     Private Function GetInitSetupByHttp() As Boolean
         Dim risposta As String
         Dim dati() As String
-        risposta = HttpDataLink("&c=10&fi=" & (100).ToString)
+        risposta = HttpDataLink("&c=10&fi=" & Firma.ToString)
         If risposta.Length = 0 Or Not _OnLine Then
             lblPbWork.Text = "ATTENZIONE:impossibile determinare la configurazione di base...(1)"
             'Genera la riga di log anche se non dovesse andare a buon fine...
@@ -149,7 +149,7 @@ Public Class frmInst1
         ' Must come before the generic "205:" test, which would also match. Returning True keeps
         ' the previous include and exclude strings, empty on first use.
         If risposta.StartsWith("205:1") Then
-            GenLog("Warning http cmd=10: nessun setup presente per " & (100).ToString)
+            GenLog("Warning http cmd=10: nessun setup presente per " & Firma.ToString)
             Return True
         End If
         If Not risposta.StartsWith("205:") Then
@@ -266,7 +266,7 @@ Public Class frmInst1
     End Sub
     Private Sub GenLog(ByVal msg As String)
         ' One file per day, e.g. setup-plg100-ddMMyy.txt, appended to by every call.
-        Dim logFile As String = Path.Combine(LocalLog(), String.Format("setup-plg{1}-{0:ddMMyy}.txt", Date.Now, 100))
+        Dim logFile As String = Path.Combine(LocalLog(), String.Format("setup-plg{1}-{0:ddMMyy}.txt", Date.Now, Firma))
         Try
             File.AppendAllText(logFile, String.Format("{0:ddMMyy HHmmss}({1}) {2}", Date.Now, msg, vbCrLf))
         Catch ex As Exception
