@@ -20,7 +20,7 @@ Public Class ProcShell
         End Get
     End Property
 
-    ReadOnly Property RetournCode As Integer
+    ReadOnly Property ReturnCode As Integer
         Get
             Return retCode
         End Get
@@ -73,7 +73,6 @@ Public Class ProcShell
     End Sub
     Public Function ExecuteGetString() As String
         Dim p As New Process()
-        Dim szSyst = Environment.GetFolderPath(Environment.SpecialFolder.System)
 
         ' 6 start process
         p.StartInfo.FileName = "cmd.exe"
@@ -119,7 +118,6 @@ Public Class ProcShell
             Dim p As New Process()
 
 
-            Dim szSyst = Environment.GetFolderPath(Environment.SpecialFolder.System)
             ' 6 start process
             p.StartInfo.FileName = "cmd.exe"
             p.StartInfo.UseShellExecute = False
@@ -162,7 +160,7 @@ Public Class ProcShell
 
             Return retCode
         Catch ex As Exception
-            ' On an exception the function returns 0 and RetournCode keeps its previous value; the
+            ' On an exception the function returns 0 and ReturnCode keeps its previous value; the
             ' message is left in stdErrorResult.
             _CapErr.AppendLine(ex.Message)
         End Try

@@ -22,7 +22,7 @@ Public Class clsRsyncTools
     End Enum
 
     Public Event DebugMessages(ByVal tipoMsg As TipoInfo, ByVal strOut As String)
-    Public Event RsyncOuputData(ByVal testo As String)
+    Public Event RsyncOutputData(ByVal testo As String)
 
     Public comando_rsync, rsync_path, sorgente, destinazione As String
     ''' <summary>Exit code of the last run's shell.</summary>
@@ -155,7 +155,7 @@ Public Class clsRsyncTools
     End Function
 
     Private Sub RiceveRighe(ByVal strLinea As String)
-        RaiseEvent RsyncOuputData(strLinea)
+        RaiseEvent RsyncOutputData(strLinea)
     End Sub
 
     ''' <summary>
@@ -177,7 +177,7 @@ Public Class clsRsyncTools
 
     Private Function BuildExtFileName(prefix As String) As String
         ' Crea un nome di file con estensione .txt
-        Return IO.Path.Combine(g.LocalRsyncRepo, prefix & 100.ToString & ".txt")
+        Return IO.Path.Combine(g.LocalRsyncRepo, prefix & g.Firma.ToString & ".txt")
     End Function
 
     ''' <summary>
