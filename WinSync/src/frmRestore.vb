@@ -621,7 +621,7 @@ Public Class frmRestore
             If tv1.Nodes.Count > 0 Then
                 ' Tree paths are appended after the list view items; both sections end each entry
                 ' with CRLF.
-                orgNome = GetNodePatshChecked(tv1.Nodes(0))
+                orgNome = GetNodePathsChecked(tv1.Nodes(0))
                 If orgNome.Length > 0 Then
                     IO.File.AppendAllText(appoPath, orgNome)
                 End If
@@ -634,7 +634,7 @@ Public Class frmRestore
             Return False
         End Try
     End Function
-    Private Function GetNodePatshChecked(Node As TreeNode) As String
+    Private Function GetNodePathsChecked(Node As TreeNode) As String
         Dim SubNode As TreeNode
         ' A checked node yields its own path with a trailing "/" and its children are not visited:
         ' "backup/docs" gives "docs/". A checked root gives "backup/", which ExtractPathPulita
@@ -645,7 +645,7 @@ Public Class frmRestore
             Dim SB As New Text.StringBuilder
             For Each SubNode In Node.Nodes
                 Dim initLen As Integer = SB.Length
-                SB.Append(GetNodePatshChecked(SubNode))
+                SB.Append(GetNodePathsChecked(SubNode))
                 If initLen < SB.Length Then
                     SB.Append(ControlChars.CrLf)
                 End If
