@@ -449,18 +449,18 @@ Public Class frmRestore
     Private Sub EseguiUnaSimulazioneToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EseguiUnaSimulazioneToolStripMenuItem.Click
         jobRunning = JobKind.Simulazione
         StartLongJob()
-        EseguiRispristino(True)
+        EseguiRipristino(True)
     End Sub
 
     Private Sub EseguiIlRispristinoToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EseguiIlRispristinoToolStripMenuItem.Click
         'Rispristino vero proprio
         jobRunning = JobKind.RestoreData
         StartLongJob()
-        EseguiRispristino(False)
+        EseguiRipristino(False)
 
     End Sub
 
-    Private Function EseguiRispristino(demoMode As Boolean) As Boolean
+    Private Function EseguiRipristino(demoMode As Boolean) As Boolean
         Dim orgParam As String
         Dim destParam As String
         Dim cmdToRun As String
@@ -590,7 +590,7 @@ Public Class frmRestore
                     orgNome = orgNome.Substring(2)
                 End If
 
-                ' A mask of "*" deletes the list file instead of writing it, so EseguiRispristino
+                ' A mask of "*" deletes the list file instead of writing it, so EseguiRipristino
                 ' builds the command without --files-from.
                 If orgNome.Length > 0 And orgNome <> "*" Then
                     IO.File.WriteAllText(appoPath, orgNome)
