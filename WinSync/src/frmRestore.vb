@@ -90,7 +90,7 @@ Public Class frmRestore
     ''' <summary>
     ''' Acts only in SaggioMode, by clicking the restore menu item as a user would.
     ''' </summary>
-    Public Sub StartBackup()
+    Public Sub StartRestore()
         If _SaggioMode Then
             EseguiIlRispristinoToolStripMenuItem.PerformClick()
         End If

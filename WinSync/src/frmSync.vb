@@ -758,7 +758,7 @@ Public Class frmSync
                             Dim nFrm As New frmRestore
                             nFrm.SaggioMode = True
                             nFrm.JobUsed = hJ
-                            nFrm.StartBackup()
+                            nFrm.StartRestore()
                             If nFrm.LastMsg.Length > 0 Then
                                 Saggio.WriteSTS(clsSaggio.sts.ErrRipristino & "$" & hJ.IDaggio)
                             Else
