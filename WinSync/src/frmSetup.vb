@@ -281,7 +281,7 @@ Public Class frmSetup
     '
     ' valida ID e contratto
     '
-    Private Function IsASCII(c As Char) As Boolean
+    Private Function IsRejectedChar(c As Char) As Boolean
         ' Backspace must pass, or typed characters could not be deleted.
         If c = ChrW(Keys.Back) Then
             Return False
@@ -293,7 +293,7 @@ Public Class frmSetup
     End Function
 
     Private Sub txtContratto_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtContratto.KeyPress
-        If IsASCII(e.KeyChar) Then
+        If IsRejectedChar(e.KeyChar) Then
             e.Handled = True
             txtContratto.Focus()
         End If
