@@ -544,11 +544,11 @@ Public Class frmSync
 
     Private Sub StatoDelleAttivitàToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles StatoDelleAttivitàToolStripMenuItem.Click
         Try
-            Dim FrmIttPeople As New frmViewJob()
-            FrmIttPeople.StartViewJob(HttpCmd)
-            FrmIttPeople.Show(Me)
-            FrmIttPeople.Top = Me.Top
-            FrmIttPeople.Left = Me.Left
+            Dim FrmJobs As New frmViewJob()
+            FrmJobs.StartViewJob(HttpCmd)
+            FrmJobs.Show(Me)
+            FrmJobs.Top = Me.Top
+            FrmJobs.Left = Me.Left
         Catch ex As Exception
             Log.Write(ex.Message, "StatoDelleAttivita", Log.TipoErrore.Erro)
         End Try
@@ -811,8 +811,8 @@ Public Class frmSync
                     Dim wBkCfg As New clsSetupBackup
                     For Each xbkRow As String In Vars
                         Dim bk As New clsSetupBackup.bkJob
-                        Dim xDirectles() As String = xbkRow.Split("$"c)
-                        Dim xStringRiga() As String = xDirectles(0).Split("|"c)
+                        Dim xParts() As String = xbkRow.Split("$"c)
+                        Dim xStringRiga() As String = xParts(0).Split("|"c)
                         bk.Riga = CvType.SafeInt(xStringRiga(0), 0)
                         bk.idRisorsa = CvType.SafeInt(xStringRiga(1), 0)
                         bk.Path = xStringRiga(2)
@@ -821,11 +821,11 @@ Public Class frmSync
                         bk.NumMod = CvType.SafeInt(xStringRiga(5), 0)
                         bk.NumSec = CvType.SafeInt(xStringRiga(6), 0)
                         bk.status = CvType.SafeInt(xStringRiga(7), 0)
-                        xStringRiga = xDirectles(1).Split("|"c)
+                        xStringRiga = xParts(1).Split("|"c)
                         For nrow As Integer = 0 To xStringRiga.Length - 1
                             bk.excList.Add(xStringRiga(nrow))
                         Next
-                        xStringRiga = xDirectles(2).Split("|"c)
+                        xStringRiga = xParts(2).Split("|"c)
                         For nrow As Integer = 0 To xStringRiga.Length - 1
                             bk.incList.Add(xStringRiga(nrow))
                         Next
