@@ -203,7 +203,7 @@ Public Class frmSync
                             End If
 
                         Else
-                            Saggio.WriteSTS("1002")
+                            Saggio.WriteSTS(clsSaggio.sts.ErrInit)
                         End If
                     End If
                     NotifyIcon1.ShowBalloonTip(5, "winsync in errore", "WinSync non è stato inizializzato correttamente. Ritento fra poco.", ToolTipIcon.Error)
@@ -368,7 +368,7 @@ Public Class frmSync
         Dim wCFG As New frmSetup
         wCFG.LoadDefaults()
         If wCFG.DownLoadSetup = False Then
-            Saggio.WriteSTS("1001")
+            Saggio.WriteSTS(clsSaggio.sts.ErrSetup)
             Me.TimerCore.Tag = 9
             Me.TimerCore.Interval = 5000
         Else
@@ -420,7 +420,7 @@ Public Class frmSync
                 End If
             End If
         Else
-            Saggio.WriteSTS("102" & "$" & Job.IDaggio & "$" & Job.LastExitCode)
+            Saggio.WriteSTS(clsSaggio.sts.bkpEnd & "$" & Job.IDaggio & "$" & Job.LastExitCode)
             If Job.LastExitCode = 0 Then
                 msg = "backup:" & Job.Descrizione & " concluso."
             Else
@@ -762,7 +762,7 @@ Public Class frmSync
                             If nFrm.LastMsg.Length > 0 Then
                                 Saggio.WriteSTS(clsSaggio.sts.ErrRipristino & "$" & hJ.IDaggio)
                             Else
-                                Saggio.WriteSTS("130" & "$" & hJ.IDaggio)
+                                Saggio.WriteSTS(clsSaggio.sts.ripristinoEnd & "$" & hJ.IDaggio)
                             End If
                             Exit For
                         End If
