@@ -5,7 +5,7 @@ Public Class frmSetup
 
     Private Sub frmSetup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' A level below 10 is treated as first run, and only the message text differs.
-        If g.cfg_level_ok() < 10 Then
+        If g.cfg_level_ok() < g.DEF_LevelOK Then
             lblMsg.Text = "Inizializzazione del client: sembra che questa sia la prima volta che il " & _
                 "programma viene messo in esecuzione." & _
                 "Occorre quindi registrarsi sul sito di controllo, fornendo ora le informazioni che seguono." & _
@@ -92,7 +92,7 @@ Public Class frmSetup
         ' An ssh_ok value of 10 means the key is already installed. Registration then runs again
         ' only when ssh_ok is anything else, and otherwise the stored idpc, ssh_ok and debug_level
         ' are written back unchanged.
-        If CvType.SafeInt(g.OptSet.GetSettings("defaults", "ssh_ok", "0"), 0) <> 10 Then
+        If CvType.SafeInt(g.OptSet.GetSettings("defaults", "ssh_ok", "0"), 0) <> g.DEF_LevelOK Then
             '
             ' prendi anche il file della chiave se non è già stato fatto
             '
@@ -172,7 +172,7 @@ Public Class frmSetup
             End If
             newID_PC = sr(1)
             ' Storing 10 here is what makes later saves skip registration and key download.
-            newSSH_OK = 10
+            newSSH_OK = g.DEF_LevelOK
             newDEBUG_LEVEL = 2
         Else
             newID_PC = CStr(CvType.SafeInt(g.OptSet.GetSettings("defaults", "idpc", "0"), 0))

@@ -83,7 +83,7 @@ Public Class frmSync
             End If
         End If
         Dim flagSilent As Boolean = True
-        Do While cfg_level_ok() < 10 And flagSilent = True
+        Do While cfg_level_ok() < DEF_LevelOK And flagSilent = True
             If Saggio.Enabled = True Then
                 SilentCFG()
                 flagSilent = False
@@ -181,7 +181,7 @@ Public Class frmSync
                     SetupBottoni(False)
                     Me.TimerCore.Interval = 5000
                     Me.TimerCore.Tag = 1
-                    If HttpCmd.ssh_is_ok = False And HttpCmd.TipoAuth = 2 Or cfg_level_ok() < 10 Then
+                    If HttpCmd.ssh_is_ok = False And HttpCmd.TipoAuth = 2 Or cfg_level_ok() < DEF_LevelOK Then
                         If Saggio.Enabled Then
                             SilentCFG()
                         Else
