@@ -331,13 +331,11 @@ Public Class frmRestore
 
     Private Function EsegueRsync(comando_rsync As String) As Boolean
         Dim objRs As ProcShell
-        Dim Tmp As String
         Dim MetTrace As String = "EsegueRsyncExternal::" & Job.Modulo
         Try
             objRs = New ProcShell(comando_rsync)
             If g.debug_level > 0 Then
-                Tmp = "Esecuzione:" & objRs.Comando & " " & MetTrace
-                Log.TraceOut(Tmp, True)
+                Log.TraceOut("Esecuzione:" & objRs.Comando & " " & MetTrace, True)
             End If
 
             objRs.TraceOutEvent = New ProcShell.TraceOutput(AddressOf ReceiveString)
@@ -350,14 +348,12 @@ Public Class frmRestore
             If LastResponseInfo.IndexOf("bytes/sec") > 0 And LastResponseInfo.IndexOf("total size is ") > 0 And LastResponseInfo.IndexOf("speedup is ") > 0 And Not objRs.RsyncError Then
                 Return True
             Else
-                Tmp = objRs.stdErrorResult
-                Log.TraceErrOut(Tmp, False)
+                Log.TraceErrOut(objRs.stdErrorResult, False)
 
                 Return False
             End If
         Catch ex As Exception
-            Tmp = "Error:" & ex.Message
-            Log.Write(Tmp, MetTrace, Log.TipoErrore.Erro)
+            Log.Write("Error:" & ex.Message, MetTrace, Log.TipoErrore.Erro)
             Return False
         End Try
 
@@ -629,8 +625,7 @@ Public Class frmRestore
 
             Return True
         Catch ex As Exception
-            Dim Tmp As String = "Errore grave nel ripristino (creazione file)" & ex.Message
-            Log.Write(Tmp, "", Log.TipoErrore.Info)
+            Log.Write("Errore grave nel ripristino (creazione file)" & ex.Message, "", Log.TipoErrore.Info)
             Return False
         End Try
     End Function

@@ -670,7 +670,6 @@ Public Class frmSync
         Dim strId As String = ""
         Dim Vars As New List(Of String)
         Dim ComandoSaggio As New List(Of String)
-        Dim xRetMsg As List(Of String)
         Saggio.ReadIN(strId, strMsg, Vars)
         If strId.Length = 0 And strMsg.Length = 0 Then Exit Sub
         Try
@@ -848,8 +847,7 @@ Public Class frmSync
                     End If
                     ComandoSaggio.Add("0")
             End Select
-            xRetMsg = ComandoSaggio
-            Saggio.WriteOUT(xRetMsg.ToArray)
+            Saggio.WriteOUT(ComandoSaggio.ToArray)
         Catch ex As Exception
 
         End Try

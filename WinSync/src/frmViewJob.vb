@@ -25,7 +25,6 @@ Public Class frmViewJob
         End If
 
         Dim Counter As Integer
-        Dim lvHeader As New ColumnHeader
         With lstJob
             Dim lvItem As ListViewItem
 
