@@ -184,7 +184,7 @@ Public Class frmSetup
         g.OptSet.WriteSettings("defaults", "http_handle", txtUrl.Text)
         g.OptSet.WriteSettings("defaults", "idcontratto", txtContratto.Text)
         g.OptSet.WriteSettings("defaults", "debug_level", newDEBUG_LEVEL.ToString)
-        g.OptSet.WriteSettings("defaults", "idpc", newID_PC.ToString)
+        g.OptSet.WriteSettings("defaults", "idpc", newID_PC)
         g.OptSet.WriteSettings("defaults", "ssh_ok", newSSH_OK.ToString)
         g.OptSet.WriteSettings("ProxySettings", "ProxyUrl", txtProxyUrl.Text)
         g.OptSet.WriteSettings("ProxySettings", "ProxyPort", txtProxyPort.Text)
