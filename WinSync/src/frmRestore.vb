@@ -90,7 +90,7 @@ Public Class frmRestore
     ''' <summary>
     ''' Acts only in SaggioMode, by clicking the restore menu item as a user would.
     ''' </summary>
-    Public Sub StartBackup()
+    Public Sub StartRestore()
         If _SaggioMode Then
             EseguiIlRispristinoToolStripMenuItem.PerformClick()
         End If
@@ -331,13 +331,11 @@ Public Class frmRestore
 
     Private Function EsegueRsync(comando_rsync As String) As Boolean
         Dim objRs As ProcShell
-        Dim Tmp As String
         Dim MetTrace As String = "EsegueRsyncExternal::" & Job.Modulo
         Try
             objRs = New ProcShell(comando_rsync)
             If g.debug_level > 0 Then
-                Tmp = "Esecuzione:" & objRs.Comando & " " & MetTrace
-                Log.TraceOut(Tmp, True)
+                Log.TraceOut("Esecuzione:" & objRs.Comando & " " & MetTrace, True)
             End If
 
             objRs.TraceOutEvent = New ProcShell.TraceOutput(AddressOf ReceiveString)
@@ -350,14 +348,12 @@ Public Class frmRestore
             If LastResponseInfo.IndexOf("bytes/sec") > 0 And LastResponseInfo.IndexOf("total size is ") > 0 And LastResponseInfo.IndexOf("speedup is ") > 0 And Not objRs.RsyncError Then
                 Return True
             Else
-                Tmp = objRs.stdErrorResult
-                Log.TraceErrOut(Tmp, False)
+                Log.TraceErrOut(objRs.stdErrorResult, False)
 
                 Return False
             End If
         Catch ex As Exception
-            Tmp = "Error:" & ex.Message
-            Log.Write(Tmp, MetTrace, Log.TipoErrore.Erro)
+            Log.Write("Error:" & ex.Message, MetTrace, Log.TipoErrore.Erro)
             Return False
         End Try
 
@@ -449,18 +445,18 @@ Public Class frmRestore
     Private Sub EseguiUnaSimulazioneToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EseguiUnaSimulazioneToolStripMenuItem.Click
         jobRunning = JobKind.Simulazione
         StartLongJob()
-        EseguiRispristino(True)
+        EseguiRipristino(True)
     End Sub
 
     Private Sub EseguiIlRispristinoToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EseguiIlRispristinoToolStripMenuItem.Click
         'Rispristino vero proprio
         jobRunning = JobKind.RestoreData
         StartLongJob()
-        EseguiRispristino(False)
+        EseguiRipristino(False)
 
     End Sub
 
-    Private Function EseguiRispristino(demoMode As Boolean) As Boolean
+    Private Function EseguiRipristino(demoMode As Boolean) As Boolean
         Dim orgParam As String
         Dim destParam As String
         Dim cmdToRun As String
@@ -590,7 +586,7 @@ Public Class frmRestore
                     orgNome = orgNome.Substring(2)
                 End If
 
-                ' A mask of "*" deletes the list file instead of writing it, so EseguiRispristino
+                ' A mask of "*" deletes the list file instead of writing it, so EseguiRipristino
                 ' builds the command without --files-from.
                 If orgNome.Length > 0 And orgNome <> "*" Then
                     IO.File.WriteAllText(appoPath, orgNome)
@@ -621,7 +617,7 @@ Public Class frmRestore
             If tv1.Nodes.Count > 0 Then
                 ' Tree paths are appended after the list view items; both sections end each entry
                 ' with CRLF.
-                orgNome = GetNodePatshChecked(tv1.Nodes(0))
+                orgNome = GetNodePathsChecked(tv1.Nodes(0))
                 If orgNome.Length > 0 Then
                     IO.File.AppendAllText(appoPath, orgNome)
                 End If
@@ -629,12 +625,11 @@ Public Class frmRestore
 
             Return True
         Catch ex As Exception
-            Dim Tmp As String = "Errore grave nel ripristino (creazione file)" & ex.Message
-            Log.Write(Tmp, "", Log.TipoErrore.Info)
+            Log.Write("Errore grave nel ripristino (creazione file)" & ex.Message, "", Log.TipoErrore.Info)
             Return False
         End Try
     End Function
-    Private Function GetNodePatshChecked(Node As TreeNode) As String
+    Private Function GetNodePathsChecked(Node As TreeNode) As String
         Dim SubNode As TreeNode
         ' A checked node yields its own path with a trailing "/" and its children are not visited:
         ' "backup/docs" gives "docs/". A checked root gives "backup/", which ExtractPathPulita
@@ -645,7 +640,7 @@ Public Class frmRestore
             Dim SB As New Text.StringBuilder
             For Each SubNode In Node.Nodes
                 Dim initLen As Integer = SB.Length
-                SB.Append(GetNodePatshChecked(SubNode))
+                SB.Append(GetNodePathsChecked(SubNode))
                 If initLen < SB.Length Then
                     SB.Append(ControlChars.CrLf)
                 End If

@@ -83,7 +83,7 @@ Public Class frmSync
             End If
         End If
         Dim flagSilent As Boolean = True
-        Do While cfg_level_ok() < 10 And flagSilent = True
+        Do While cfg_level_ok() < DEF_LevelOK And flagSilent = True
             If Saggio.Enabled = True Then
                 SilentCFG()
                 flagSilent = False
@@ -181,7 +181,7 @@ Public Class frmSync
                     SetupBottoni(False)
                     Me.TimerCore.Interval = 5000
                     Me.TimerCore.Tag = 1
-                    If HttpCmd.ssh_is_ok = False And HttpCmd.TipoAuth = 2 Or cfg_level_ok() < 10 Then
+                    If HttpCmd.ssh_is_ok = False And HttpCmd.TipoAuth = 2 Or cfg_level_ok() < DEF_LevelOK Then
                         If Saggio.Enabled Then
                             SilentCFG()
                         Else
@@ -203,7 +203,7 @@ Public Class frmSync
                             End If
 
                         Else
-                            Saggio.WriteSTS("1002")
+                            Saggio.WriteSTS(clsSaggio.sts.ErrInit)
                         End If
                     End If
                     NotifyIcon1.ShowBalloonTip(5, "winsync in errore", "WinSync non è stato inizializzato correttamente. Ritento fra poco.", ToolTipIcon.Error)
@@ -368,7 +368,7 @@ Public Class frmSync
         Dim wCFG As New frmSetup
         wCFG.LoadDefaults()
         If wCFG.DownLoadSetup = False Then
-            Saggio.WriteSTS("1001")
+            Saggio.WriteSTS(clsSaggio.sts.ErrSetup)
             Me.TimerCore.Tag = 9
             Me.TimerCore.Interval = 5000
         Else
@@ -420,7 +420,7 @@ Public Class frmSync
                 End If
             End If
         Else
-            Saggio.WriteSTS("102" & "$" & Job.IDaggio & "$" & Job.LastExitCode)
+            Saggio.WriteSTS(clsSaggio.sts.bkpEnd & "$" & Job.IDaggio & "$" & Job.LastExitCode)
             If Job.LastExitCode = 0 Then
                 msg = "backup:" & Job.Descrizione & " concluso."
             Else
@@ -544,11 +544,11 @@ Public Class frmSync
 
     Private Sub StatoDelleAttivitàToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles StatoDelleAttivitàToolStripMenuItem.Click
         Try
-            Dim FrmIttPeople As New frmViewJob()
-            FrmIttPeople.StartViewJob(HttpCmd)
-            FrmIttPeople.Show(Me)
-            FrmIttPeople.Top = Me.Top
-            FrmIttPeople.Left = Me.Left
+            Dim FrmJobs As New frmViewJob()
+            FrmJobs.StartViewJob(HttpCmd)
+            FrmJobs.Show(Me)
+            FrmJobs.Top = Me.Top
+            FrmJobs.Left = Me.Left
         Catch ex As Exception
             Log.Write(ex.Message, "StatoDelleAttivita", Log.TipoErrore.Erro)
         End Try
@@ -670,7 +670,6 @@ Public Class frmSync
         Dim strId As String = ""
         Dim Vars As New List(Of String)
         Dim ComandoSaggio As New List(Of String)
-        Dim xRetMsg As List(Of String)
         Saggio.ReadIN(strId, strMsg, Vars)
         If strId.Length = 0 And strMsg.Length = 0 Then Exit Sub
         Try
@@ -758,11 +757,11 @@ Public Class frmSync
                             Dim nFrm As New frmRestore
                             nFrm.SaggioMode = True
                             nFrm.JobUsed = hJ
-                            nFrm.StartBackup()
+                            nFrm.StartRestore()
                             If nFrm.LastMsg.Length > 0 Then
                                 Saggio.WriteSTS(clsSaggio.sts.ErrRipristino & "$" & hJ.IDaggio)
                             Else
-                                Saggio.WriteSTS("130" & "$" & hJ.IDaggio)
+                                Saggio.WriteSTS(clsSaggio.sts.ripristinoEnd & "$" & hJ.IDaggio)
                             End If
                             Exit For
                         End If
@@ -811,8 +810,8 @@ Public Class frmSync
                     Dim wBkCfg As New clsSetupBackup
                     For Each xbkRow As String In Vars
                         Dim bk As New clsSetupBackup.bkJob
-                        Dim xDirectles() As String = xbkRow.Split("$"c)
-                        Dim xStringRiga() As String = xDirectles(0).Split("|"c)
+                        Dim xParts() As String = xbkRow.Split("$"c)
+                        Dim xStringRiga() As String = xParts(0).Split("|"c)
                         bk.Riga = CvType.SafeInt(xStringRiga(0), 0)
                         bk.idRisorsa = CvType.SafeInt(xStringRiga(1), 0)
                         bk.Path = xStringRiga(2)
@@ -821,11 +820,11 @@ Public Class frmSync
                         bk.NumMod = CvType.SafeInt(xStringRiga(5), 0)
                         bk.NumSec = CvType.SafeInt(xStringRiga(6), 0)
                         bk.status = CvType.SafeInt(xStringRiga(7), 0)
-                        xStringRiga = xDirectles(1).Split("|"c)
+                        xStringRiga = xParts(1).Split("|"c)
                         For nrow As Integer = 0 To xStringRiga.Length - 1
                             bk.excList.Add(xStringRiga(nrow))
                         Next
-                        xStringRiga = xDirectles(2).Split("|"c)
+                        xStringRiga = xParts(2).Split("|"c)
                         For nrow As Integer = 0 To xStringRiga.Length - 1
                             bk.incList.Add(xStringRiga(nrow))
                         Next
@@ -848,8 +847,7 @@ Public Class frmSync
                     End If
                     ComandoSaggio.Add("0")
             End Select
-            xRetMsg = ComandoSaggio
-            Saggio.WriteOUT(xRetMsg.ToArray)
+            Saggio.WriteOUT(ComandoSaggio.ToArray)
         Catch ex As Exception
 
         End Try
