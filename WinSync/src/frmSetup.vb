@@ -190,7 +190,7 @@ Public Class frmSetup
         g.OptSet.WriteSettings("ProxySettings", "ProxyPort", txtProxyPort.Text)
         g.OptSet.WriteSettings("ProxySettings", "ProxyUser", txtProxyUser.Text)
         ' Stored encrypted; LoadDefaults decrypts the same entry with DecryptString.
-        g.OptSet.WriteSettings("ProxySettings", "ProxyPwd", g.EnryptString(txtProxyPwd.Text))
+        g.OptSet.WriteSettings("ProxySettings", "ProxyPwd", g.EncryptString(txtProxyPwd.Text))
         lblResult.Text = ""
         Return True
 

@@ -228,7 +228,7 @@ Public Class g
     End Function
 
 
-    Public Shared Function EnryptString(ByVal strEncrypted As String) As String
+    Public Shared Function EncryptString(ByVal strEncrypted As String) As String
         Try
             Return Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(strEncrypted))
         Catch ex As Exception
