@@ -611,7 +611,7 @@ Public Class clsCommPrc
             targetSRC = ExpandDriveCw(cmd.ToString, "c")
         End If
 
-        targetDST = BuildDestinazioneAggironamenti(job, CustomDst)
+        targetDST = BuildDestinazioneAggiornamenti(job, CustomDst)
         If CustomOptions.Length = 0 Then
             CustomOptions = "-avzi --delete --partial"
         Else
@@ -646,7 +646,7 @@ Public Class clsCommPrc
     Public Function FileNameStep4Plugin(ByVal firma As Integer) As String
         Return System.IO.Path.Combine(Application.StartupPath, firma.ToString & "x.pax")
     End Function
-    Public Function BuildDestinazioneAggironamenti(job As JobSync, Optional CustomDst As String = "") As String
+    Public Function BuildDestinazioneAggiornamenti(job As JobSync, Optional CustomDst As String = "") As String
         Dim targetDST As String = JoinBarre(_LocalRepository.Trim, job.Modulo.Trim, "\")
         If targetDST.Length <= 3 And Mid(targetDST, 2, 1) = ":" Or targetDST.IndexOf("..") > 0 Then
             Dim newTarget As String = System.IO.Path.Combine(System.IO.Path.Combine(Application.StartupPath, "repo"), job.Modulo)

@@ -273,7 +273,7 @@ Public Class clsPassi
             Return False
         End If
         Try
-            Dim pf As String = System.IO.Path.Combine(Job.ParentCmd.BuildDestinazioneAggironamenti(Job, ""), nomefile)
+            Dim pf As String = System.IO.Path.Combine(Job.ParentCmd.BuildDestinazioneAggiornamenti(Job, ""), nomefile)
             ' True means the path is missing, so the step is marked to be skipped.
             If tipo = "dir" Then Return Not System.IO.Directory.Exists(pf)
             Return Not System.IO.File.Exists(pf)
