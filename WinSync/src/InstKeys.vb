@@ -70,7 +70,7 @@ Public Class InstKeys
         End Get
     End Property
 
-    Public Property ServerIpAddess As String
+    Public Property ServerIpAddress As String
         Set(value As String)
             _ServerIpAddress = value
         End Set
@@ -210,7 +210,7 @@ Public Class InstKeys
     '------------------------------------------------
     Public Function GetIpByUrl() As String
         Try
-            ' Only the first address returned is used; on failure ServerIpAddess is cleared and ""
+            ' Only the first address returned is used; on failure ServerIpAddress is cleared and ""
             ' is returned.
             Dim ipHostEntry As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(_ServerUrl)
             _ServerIpAddress = ipHostEntry.AddressList(0).ToString()
