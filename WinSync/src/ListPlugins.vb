@@ -35,7 +35,7 @@ Public Class ListPlugins
     Sub Add(plug As WrapPlug)
         lstPlug.Add(plug)
     End Sub
-    Function GetListJob() As List(Of WrapPlug)
+    Function GetListPlugins() As List(Of WrapPlug)
         Return lstPlug
     End Function
     Sub Clear()

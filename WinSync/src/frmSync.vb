@@ -433,7 +433,7 @@ Public Class frmSync
     Private Sub ResetMenuAppAgg()
         mnuEleAgg.Items.Clear()
         AggiornamentiToolStripMenuItem.DropDownItems.Clear()
-        For Each wp As WrapPlug In WPlugs.GetListJob()
+        For Each wp As WrapPlug In WPlugs.GetListPlugins()
             If wp.FlagMenu Then
                 mnuEleAgg.Items.Add(wp.PluginDescription).Tag = wp.Firma.ToString
                 Dim iClk As New ToolStripMenuItem(wp.PluginDescription)

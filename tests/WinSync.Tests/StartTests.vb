@@ -30,7 +30,7 @@ Public Class StartTests
         Try
             Dim lista As New WinSync.ListPlugins()
             Assert.True(lista.LoadPlugins())
-            Assert.Equal({100, 200}, lista.GetListJob().Select(Function(p) p.Firma).OrderBy(Function(f) f))
+            Assert.Equal({100, 200}, lista.GetListPlugins().Select(Function(p) p.Firma).OrderBy(Function(f) f))
             Assert.True(lista.GetPluginByFirma(200).FlagMenu)
             Assert.False(lista.GetPluginByFirma(100).FlagMenu)
             Assert.Equal("Applica aggiornamento Belrinor", lista.GetPluginByFirma(100).PluginDescription)
