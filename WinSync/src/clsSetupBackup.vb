@@ -198,7 +198,7 @@ Public Class clsSetupBackup
         Private Function InitSyncSystem() As Boolean
             Dim reply As String = Http.HttpGet("id=" & g.idcontratto() & "&pc=" & g.idpc().ToString())
             If reply.StartsWith("500:") Then
-                Dim tokenStr() As String = reply.Substring(4).Split(CType(";", Char))
+                Dim tokenStr() As String = reply.Substring(4).Split(";"c)
                 If tokenStr.Length < 3 Then
                     _OnLine = False
                     Return False
