@@ -703,11 +703,11 @@ Public Class clsCommPrc
         DestinazioneRemotaListaDir.Clear()
         Dim isRestoreLike4Param As Boolean = (job.TipoJob = 2 Or job.TipoJob = 3 Or job.TipoJob = 5 Or job.TipoJob = 6) And (TipoAuth = 1 Or TipoAuth = 2)
         Dim listServPath() As String = GetPathWithoutDrive(pathInclude).Split({"\"c, "/"c})
-        Dim defferenzialBK = New System.Text.StringBuilder()
+        Dim differenzialeBK = New System.Text.StringBuilder()
         For Each Sp As String In listServPath
             If Sp.Length > 0 Then
-                AppendPathToSb(defferenzialBK, Sp)
-                DestinazioneRemotaListaDir.Add(defferenzialBK.ToString)
+                AppendPathToSb(differenzialeBK, Sp)
+                DestinazioneRemotaListaDir.Add(differenzialeBK.ToString)
             End If
         Next
         If _LocalBackupPathRoot.Length = 0 Then
@@ -785,11 +785,11 @@ Public Class clsCommPrc
         job.Modulo = job.Modulo.Replace("\", "/").Trim
         Dim cmd2 As String = ""
         Dim listServPath() As String = GetPathWithoutDrive(job.Modulo).Split("/")
-        Dim defferenzialBK = New System.Text.StringBuilder()
+        Dim differenzialeBK = New System.Text.StringBuilder()
         For Each Sp As String In listServPath
             If Sp.Length > 0 Then
-                AppendPathToSb(defferenzialBK, Sp)
-                DestinazioneRemotaListaDir.Add(defferenzialBK.ToString)
+                AppendPathToSb(differenzialeBK, Sp)
+                DestinazioneRemotaListaDir.Add(differenzialeBK.ToString)
             End If
         Next
 
@@ -1141,16 +1141,16 @@ Public Class clsCommPrc
         Return p1s & slash & p2s
     End Function
 
-    Public Function ExpandDriveCw(ByVal MyPath As String, ByVal Optional drv As String = "c", Optional ByVal isFle As Boolean = False) As String
+    Public Function ExpandDriveCw(ByVal MyPath As String, ByVal Optional drv As String = "c", Optional ByVal isFile As Boolean = False) As String
         If MyPath.Length = 0 Then Return MyPath
         If MyPath.Substring(1, 1) = ":" Then
             drv = MyPath.Substring(0, 1).ToLower
         End If
         If MyPath.ToLower.StartsWith(drv & ":\") Then
             Dim str As String = MyPath.ToLower.Replace(drv & ":\", "/cygdrive/" & drv & "/").Replace("\", "/")
-            Return IIf(str.EndsWith("/"), str, str & IIf(isFle, "", "/"))
+            Return IIf(str.EndsWith("/"), str, str & IIf(isFile, "", "/"))
         Else
-            Return IIf(MyPath.EndsWith("/"), MyPath, MyPath & IIf(isFle, "", "/")).ToString.Replace("\", "/")
+            Return IIf(MyPath.EndsWith("/"), MyPath, MyPath & IIf(isFile, "", "/")).ToString.Replace("\", "/")
         End If
     End Function
 

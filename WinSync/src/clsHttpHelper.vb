@@ -103,9 +103,9 @@ Public Class clsHttpHelper
             ErrorMessage = ""
             Dim client As New WebClient()
             SetupProxy(client)
-            Dim byties As Byte() = client.UploadValues(getHttpHandle, "POST", nvc)
+            Dim bytes As Byte() = client.UploadValues(getHttpHandle, "POST", nvc)
             ' The reply is decoded with the system default ANSI code page, not UTF-8.
-            Return System.Text.Encoding.Default.GetString(byties)
+            Return System.Text.Encoding.Default.GetString(bytes)
         Catch ex As Exception
             ErrorMessage = ex.Message
             Return ""
