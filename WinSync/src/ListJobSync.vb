@@ -43,7 +43,6 @@ Public Class ListJobSync
         Return JobSync.ProcessRunning
     End Function
     Private Sub EndQueue()
-        Dim sec As Double = JobSync.GetTicksElapsed / 1000
         JobSync.PrepareToRun()
     End Sub
 

@@ -119,7 +119,6 @@ Public Class ProcShell
     Public Function ExecuteGetString() As String
         Try
             myProcess = New Process()
-            Dim getPath As String = Environment.GetFolderPath(Environment.SpecialFolder.System)
             CntActivity = 0
             myProcess.StartInfo.FileName = "cmd.exe"
             myProcess.StartInfo.UseShellExecute = False
@@ -225,7 +224,6 @@ Public Class ProcShell
     Public Function ExecuteWithEvents() As Integer
         Try
             myProcess = New Process()
-            Dim getPath As String = Environment.GetFolderPath(Environment.SpecialFolder.System)
             CntActivity = 0
             myProcess.StartInfo.FileName = "cmd.exe"
             myProcess.StartInfo.UseShellExecute = False

@@ -431,10 +431,6 @@ Public Class clsCommPrc
                             If Val.Length < 6 OrElse Integer.TryParse(Val(5), _TipoAuth) = False Then
                                 _TipoAuth = 1
                             End If
-
-                            Dim n1 As Integer = _RemoteBackupServer.Length
-                            Dim n2 As Integer = _RemoteBackupRoot.Length
-                            Dim n3 As Integer = _LocalBackupPathRoot.Length
                         End If
                     ElseIf saggio.StartsWith("201:2") Then
                         If Val.Length >= 5 Then
@@ -449,9 +445,6 @@ Public Class clsCommPrc
                             If Val.Length < 6 OrElse Integer.TryParse(Val(5), _TipoAuth) = False Then
                                 _TipoAuth = 1
                             End If
-                            Dim n1 As Integer = _UrlRsyncServer.Length
-                            Dim n2 As Integer = _RemoteRepositoryRoot.Length
-                            Dim n3 As Integer = _LocalRepository.Length
                         End If
                     ElseIf saggio.StartsWith("201:3") Then
                         If Val.Length >= 2 Then
