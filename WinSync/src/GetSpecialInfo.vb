@@ -91,9 +91,7 @@ Public Class GetSpecialInfo
 
 
     Public Shared Function GetOSstamp() As String
-        Dim oris As New StringBuilder
-        oris.Append(Environment.OSVersion.ToString)
-        Return oris.ToString
+        Return Environment.OSVersion.ToString
     End Function
 
 End Class

@@ -200,9 +200,7 @@ Public Class InstKeys
         If Posix < 0 Then
             Return ""
         End If
-        Dim ArraychaveStr = cutBuff.Substring(0, Posix + 2).Trim()
-
-        Return ArraychaveStr
+        Return cutBuff.Substring(0, Posix + 2).Trim()
     End Function
 
     '------------------------------------------------
