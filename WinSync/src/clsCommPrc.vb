@@ -318,7 +318,7 @@ Public Class clsCommPrc
             Else
                 _VersioneServer = ris(1)
                 If ris(1).StartsWith(VersioneATTESA) = False Then
-                    Log.Write("Errore inizializzando il sistema, server errato, attesa:1.0.1.11 trovata:" & ris(1), "", Log.TipoErrore.Info)
+                    Log.Write("Errore inizializzando il sistema, server errato, attesa:" & VersioneATTESA & " trovata:" & ris(1), "", Log.TipoErrore.Info)
                     _NeedUpdate = True
                     Return False
                 Else
