@@ -20,7 +20,7 @@ Public Class ProcShell
     Private CntActivity As Integer = 0
 
     Property logDebug As Boolean = False
-    Property usePsExec As Boolean = False
+    Property useRunAs As Boolean = False
     Public ReadOnly Property RsyncError As Boolean
         Get
             ' Any nonzero exit code except 24 counts as an error; for example, 23 is an error and
@@ -126,9 +126,9 @@ Public Class ProcShell
             myProcess.StartInfo.RedirectStandardInput = True
             myProcess.StartInfo.RedirectStandardOutput = True
             myProcess.StartInfo.RedirectStandardError = True
-            ' Runs as another user only when usePsExec is set and both CommandUser and
+            ' Runs as another user only when useRunAs is set and both CommandUser and
             ' CommandPassword are non-empty. The stored password is decrypted here.
-            If usePsExec And CommandUser.Length > 0 And CommandPassword.Length > 0 Then
+            If useRunAs And CommandUser.Length > 0 And CommandPassword.Length > 0 Then
                 Dim cr As New cTripleDES
                 Dim pwd As String = cr.Decrypt(CommandPassword())
                 Dim usr() As String = CommandUser.Split("\"c)
@@ -162,9 +162,9 @@ Public Class ProcShell
             'flush buffers every time
             inputStream.AutoFlush = True
             ' REM is a no-op in cmd, so this only records the flag in the session.
-            If usePsExec Then inputStream.Write("REM useRunAs=" & usePsExec & Environment.NewLine)
+            If useRunAs Then inputStream.Write("REM useRunAs=" & useRunAs & Environment.NewLine)
             'We're in!
-            If usePsExec And CommandUser.Length > 0 And CommandPassword.Length > 0 Then
+            If useRunAs And CommandUser.Length > 0 And CommandPassword.Length > 0 Then
                 Dim cr As New cTripleDES
                 Dim pwd As String = cr.Decrypt(CommandPassword())
                 If logDebug Then inputStream.Write("REM CommandUser= " & CommandUser & " - Password= *****" & Environment.NewLine)

@@ -96,7 +96,7 @@ Public Class clsZip4
             p.logDebug = debug_level() > 1
             ' Set to True, so every command runs as the configured user whenever credentials
             ' exist.
-            p.usePsExec = True
+            p.useRunAs = True
             If debug_level() > 1 Then Log.TraceOut("*Esecuzione:" & p.Comando, True)
             Dim csrResult As String = p.ExecuteGetString.ToLower
             ' Success follows RsyncError, so exit code 24 counts as success for 7-Zip and OpenSSL
