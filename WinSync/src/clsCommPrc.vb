@@ -318,7 +318,7 @@ Public Class clsCommPrc
             Else
                 _VersioneServer = ris(1)
                 If ris(1).StartsWith(VersioneATTESA) = False Then
-                    Log.Write("Errore inizializzando il sistema, server errato, attesa:1.0.1.11 trovata:" & ris(1), "", Log.TipoErrore.Info)
+                    Log.Write("Errore inizializzando il sistema, server errato, attesa:" & VersioneATTESA & " trovata:" & ris(1), "", Log.TipoErrore.Info)
                     _NeedUpdate = True
                     Return False
                 Else
@@ -431,10 +431,6 @@ Public Class clsCommPrc
                             If Val.Length < 6 OrElse Integer.TryParse(Val(5), _TipoAuth) = False Then
                                 _TipoAuth = 1
                             End If
-
-                            Dim n1 As Integer = _RemoteBackupServer.Length
-                            Dim n2 As Integer = _RemoteBackupRoot.Length
-                            Dim n3 As Integer = _LocalBackupPathRoot.Length
                         End If
                     ElseIf saggio.StartsWith("201:2") Then
                         If Val.Length >= 5 Then
@@ -449,9 +445,6 @@ Public Class clsCommPrc
                             If Val.Length < 6 OrElse Integer.TryParse(Val(5), _TipoAuth) = False Then
                                 _TipoAuth = 1
                             End If
-                            Dim n1 As Integer = _UrlRsyncServer.Length
-                            Dim n2 As Integer = _RemoteRepositoryRoot.Length
-                            Dim n3 As Integer = _LocalRepository.Length
                         End If
                     ElseIf saggio.StartsWith("201:3") Then
                         If Val.Length >= 2 Then
@@ -611,7 +604,7 @@ Public Class clsCommPrc
             targetSRC = ExpandDriveCw(cmd.ToString, "c")
         End If
 
-        targetDST = BuildDestinazioneAggironamenti(job, CustomDst)
+        targetDST = BuildDestinazioneAggiornamenti(job, CustomDst)
         If CustomOptions.Length = 0 Then
             CustomOptions = "-avzi --delete --partial"
         Else
@@ -646,7 +639,7 @@ Public Class clsCommPrc
     Public Function FileNameStep4Plugin(ByVal firma As Integer) As String
         Return System.IO.Path.Combine(Application.StartupPath, firma.ToString & "x.pax")
     End Function
-    Public Function BuildDestinazioneAggironamenti(job As JobSync, Optional CustomDst As String = "") As String
+    Public Function BuildDestinazioneAggiornamenti(job As JobSync, Optional CustomDst As String = "") As String
         Dim targetDST As String = JoinBarre(_LocalRepository.Trim, job.Modulo.Trim, "\")
         If targetDST.Length <= 3 And Mid(targetDST, 2, 1) = ":" Or targetDST.IndexOf("..") > 0 Then
             Dim newTarget As String = System.IO.Path.Combine(System.IO.Path.Combine(Application.StartupPath, "repo"), job.Modulo)
@@ -703,11 +696,11 @@ Public Class clsCommPrc
         DestinazioneRemotaListaDir.Clear()
         Dim isRestoreLike4Param As Boolean = (job.TipoJob = 2 Or job.TipoJob = 3 Or job.TipoJob = 5 Or job.TipoJob = 6) And (TipoAuth = 1 Or TipoAuth = 2)
         Dim listServPath() As String = GetPathWithoutDrive(pathInclude).Split({"\"c, "/"c})
-        Dim defferenzialBK = New System.Text.StringBuilder()
+        Dim differenzialeBK = New System.Text.StringBuilder()
         For Each Sp As String In listServPath
             If Sp.Length > 0 Then
-                AppendPathToSb(defferenzialBK, Sp)
-                DestinazioneRemotaListaDir.Add(defferenzialBK.ToString)
+                AppendPathToSb(differenzialeBK, Sp)
+                DestinazioneRemotaListaDir.Add(differenzialeBK.ToString)
             End If
         Next
         If _LocalBackupPathRoot.Length = 0 Then
@@ -785,11 +778,11 @@ Public Class clsCommPrc
         job.Modulo = job.Modulo.Replace("\", "/").Trim
         Dim cmd2 As String = ""
         Dim listServPath() As String = GetPathWithoutDrive(job.Modulo).Split("/")
-        Dim defferenzialBK = New System.Text.StringBuilder()
+        Dim differenzialeBK = New System.Text.StringBuilder()
         For Each Sp As String In listServPath
             If Sp.Length > 0 Then
-                AppendPathToSb(defferenzialBK, Sp)
-                DestinazioneRemotaListaDir.Add(defferenzialBK.ToString)
+                AppendPathToSb(differenzialeBK, Sp)
+                DestinazioneRemotaListaDir.Add(differenzialeBK.ToString)
             End If
         Next
 
@@ -1141,16 +1134,16 @@ Public Class clsCommPrc
         Return p1s & slash & p2s
     End Function
 
-    Public Function ExpandDriveCw(ByVal MyPath As String, ByVal Optional drv As String = "c", Optional ByVal isFle As Boolean = False) As String
+    Public Function ExpandDriveCw(ByVal MyPath As String, ByVal Optional drv As String = "c", Optional ByVal isFile As Boolean = False) As String
         If MyPath.Length = 0 Then Return MyPath
         If MyPath.Substring(1, 1) = ":" Then
             drv = MyPath.Substring(0, 1).ToLower
         End If
         If MyPath.ToLower.StartsWith(drv & ":\") Then
             Dim str As String = MyPath.ToLower.Replace(drv & ":\", "/cygdrive/" & drv & "/").Replace("\", "/")
-            Return IIf(str.EndsWith("/"), str, str & IIf(isFle, "", "/"))
+            Return IIf(str.EndsWith("/"), str, str & IIf(isFile, "", "/"))
         Else
-            Return IIf(MyPath.EndsWith("/"), MyPath, MyPath & IIf(isFle, "", "/")).ToString.Replace("\", "/")
+            Return IIf(MyPath.EndsWith("/"), MyPath, MyPath & IIf(isFile, "", "/")).ToString.Replace("\", "/")
         End If
     End Function
 
