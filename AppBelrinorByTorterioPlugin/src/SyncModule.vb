@@ -280,12 +280,12 @@ Friend Module SyncModule
     ''' Base64 of the ASCII bytes, so "abc" gives "YWJj". Characters outside ASCII become "?" and do
     ''' not survive a round trip.
     ''' </summary>
-    Function EncryptString(ByVal strEncrypted As String) As String
+    Function EncryptString(ByVal strToEncrypt As String) As String
         Try
-            Dim b As Byte() = System.Text.Encoding.ASCII.GetBytes(strEncrypted)
+            Dim b As Byte() = System.Text.Encoding.ASCII.GetBytes(strToEncrypt)
             Return Convert.ToBase64String(b)
         Catch
-            Return strEncrypted
+            Return strToEncrypt
         End Try
 
     End Function

@@ -232,11 +232,11 @@ Public Module SetupHelpers
     ''' <summary>
     ''' Codifica una stringa
     ''' </summary>
-    Public Function EncryptString(strEncrypted As String) As String
+    Public Function EncryptString(strToEncrypt As String) As String
         Try
-            Return Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(strEncrypted))
+            Return Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(strToEncrypt))
         Catch
-            Return strEncrypted
+            Return strToEncrypt
         End Try
     End Function
 

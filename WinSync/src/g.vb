@@ -228,11 +228,11 @@ Public Class g
     End Function
 
 
-    Public Shared Function EncryptString(ByVal strEncrypted As String) As String
+    Public Shared Function EncryptString(ByVal strToEncrypt As String) As String
         Try
-            Return Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(strEncrypted))
+            Return Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(strToEncrypt))
         Catch ex As Exception
-            Return strEncrypted
+            Return strToEncrypt
         End Try
     End Function
 
